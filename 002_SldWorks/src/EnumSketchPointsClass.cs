@@ -1,0 +1,25 @@
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+
+namespace SldWorks
+{
+    /// <summary>
+    /// The runtime binds this class to the COM class with this GUID; changing the GUID, base
+    /// interfaces or member order breaks the binding of calls.
+    /// </summary>
+    [ComImport]
+    [Guid("83A33DCE-27C5-11CE-BFD4-00400513BB57")]
+    [ClassInterface(ClassInterfaceType.None)]
+    [TypeLibType(TypeLibTypeFlags.FCanCreate)]
+    public class EnumSketchPointsClass : IEnumSketchPoints, EnumSketchPoints
+    {
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void Next([In] int Celt, [MarshalAs(UnmanagedType.Interface), Out] out SketchPoint Rgelt, [In][Out] ref int PceltFetched);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void Skip([In] int Celt);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void Reset();
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void Clone([MarshalAs(UnmanagedType.Interface), Out] out EnumSketchPoints Ppenum);
+    }
+}
