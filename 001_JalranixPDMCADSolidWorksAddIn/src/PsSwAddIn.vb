@@ -357,7 +357,7 @@ L0:
         On Error GoTo L0
         MyLogger.Start("")
         Dim Handler As SwEventHandler
-        Dim ModelDoc As SldWorks.ModelDoc2
+        Dim ModelDoc As SwModelDocWrapper
         Dim KeyArray As Object()
         Dim i As Integer
 

@@ -70,7 +70,7 @@ Error_Handler:
     '
     ' SW-App Events Handling
     '
-    Public Function SldWorks_FileNewNotify2(ByVal newDoc As Object, ByVal doctype As Integer, ByVal templateName As String) As Integer
+    Public Function SldWorks_FileNewNotify2(ByVal newDoc As Object, ByVal doctype As Integer, ByVal templateName As String) As Integer Handles SwAppEvents.FileNewNotify2
 
         'This function handles the EVENT of "File/New" SW operation
         'NOTE: the respective DOC-EVENTS are not necessarily called after this function!
@@ -123,7 +123,7 @@ Error_Handler:
 
     End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
-    Public Function SldWorks_DocumentLoadNotify(ByVal docTitle As String, ByVal docPath As String) As Integer
+    Public Function SldWorks_DocumentLoadNotify(ByVal docTitle As String, ByVal docPath As String) As Integer Handles SwAppEvents.DocumentLoadNotify
 
         'This function is the only SW-App event which informs that a file is loaded
         '(on open, also for unloaded files, without opening them. (Like on Component Browser open of a SubAssy)
@@ -196,7 +196,7 @@ Error_Handler:
 
     End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
-    Public Function SldWorks_ActiveModelDocChangeNotify() As Integer
+    Public Function SldWorks_ActiveModelDocChangeNotify() As Integer Handles SwAppEvents.ActiveModelDocChangeNotify
 
         'NOTE: the respective DOC-EVENTS are not necessarily called after this function!
         ' (i.e. Doc.ActiveDocChangeNotify() is not called for all file types!)

@@ -83,7 +83,7 @@ Error_Handler:
     '
     ' SW-Document Events Handling
     '
-    Private Function AssemblyDoc_AddItemNotify(ByVal EntityType As Integer, ByVal itemName As String) As Integer
+    Private Function AssemblyDoc_AddItemNotify(ByVal EntityType As Integer, ByVal itemName As String) As Integer Handles AssemblyDoc.AddItemNotify
 
         ' Each event below passes its arguments and the shared handler's return code through
         ' unchanged.
@@ -91,54 +91,54 @@ Error_Handler:
 
     End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
-    Private Function AssemblyDoc_RenameItemNotify(ByVal EntityType As Integer, ByVal oldName As String, ByVal NewName As String) As Integer
+    Private Function AssemblyDoc_RenameItemNotify(ByVal EntityType As Integer, ByVal oldName As String, ByVal NewName As String) As Integer Handles AssemblyDoc.RenameItemNotify
 
         AssemblyDoc_RenameItemNotify = OnDocumentRenameItem(EntityType, oldName, NewName)
 
     End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
-    Private Function AssemblyDoc_DeleteItemNotify(ByVal EntityType As Integer, ByVal itemName As String) As Integer
+    Private Function AssemblyDoc_DeleteItemNotify(ByVal EntityType As Integer, ByVal itemName As String) As Integer Handles AssemblyDoc.DeleteItemNotify
 
         AssemblyDoc_DeleteItemNotify = OnDocumentDeleteItem(EntityType, itemName)
 
     End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
-    Private Function AssemblyDoc_ModifyNotify() As Integer
+    Private Function AssemblyDoc_ModifyNotify() As Integer Handles AssemblyDoc.ModifyNotify
 
         AssemblyDoc_ModifyNotify = OnDocumentModify()
 
     End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
-    Private Function AssemblyDoc_ComponentStateChangeNotify2(ByVal componentModel As Object, ByVal CompName As String, ByVal oldCompState As Short, ByVal newCompState As Short) As Integer
+    Private Function AssemblyDoc_ComponentStateChangeNotify2(ByVal componentModel As Object, ByVal CompName As String, ByVal oldCompState As Short, ByVal newCompState As Short) As Integer Handles AssemblyDoc.ComponentStateChangeNotify2
 
         ' Old and new component states are passed exactly as received.
         AssemblyDoc_ComponentStateChangeNotify2 = OnDocumentStateChange(componentModel, CompName, oldCompState, newCompState)
 
     End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
-    Private Function AssemblyDoc_FileReloadNotify() As Integer
+    Private Function AssemblyDoc_FileReloadNotify() As Integer Handles AssemblyDoc.FileReloadNotify
 
         AssemblyDoc_FileReloadNotify = OnDocumentReload()
 
     End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
-    Private Function AssemblyDoc_FileSavePostNotify(ByVal saveType As Integer, ByVal FileName As String) As Integer
+    Private Function AssemblyDoc_FileSavePostNotify(ByVal saveType As Integer, ByVal FileName As String) As Integer Handles AssemblyDoc.FileSavePostNotify
 
         AssemblyDoc_FileSavePostNotify = OnDocumentSave(saveType, FileName)
 
     End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
-    Private Function AssemblyDoc_DestroyNotify() As Integer
+    Private Function AssemblyDoc_DestroyNotify() As Integer Handles AssemblyDoc.DestroyNotify
 
         AssemblyDoc_DestroyNotify = OnDocumentDestroy()
 
     End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
-    Private Function AssemblyDoc_BeginInContextEditNotify(ByVal docBeingEdited As Object, ByVal DocType As Integer) As Integer
+    Private Function AssemblyDoc_BeginInContextEditNotify(ByVal docBeingEdited As Object, ByVal DocType As Integer) As Integer Handles AssemblyDoc.BeginInContextEditNotify
 
     End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
-    Private Function AssemblyDoc_EndInContextEditNotify(ByVal docBeingEdited As Object, ByVal DocType As Integer) As Integer
+    Private Function AssemblyDoc_EndInContextEditNotify(ByVal docBeingEdited As Object, ByVal DocType As Integer) As Integer Handles AssemblyDoc.EndInContextEditNotify
 
     End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------

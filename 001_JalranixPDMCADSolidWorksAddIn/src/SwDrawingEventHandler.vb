@@ -99,7 +99,7 @@ ErrorHandler:
     ''' Each notification handler returns the shared handler's Integer result unchanged.
     ''' </summary>
     Private Function DrawingDoc_AddItemNotify(ByVal EntityType As Integer, _
-                                                  ByVal itemName As String) As Integer
+                                                  ByVal itemName As String) As Integer Handles DrawingDoc.AddItemNotify
 
         Return OnDocumentAddItem(EntityType, itemName)
 
@@ -107,38 +107,38 @@ ErrorHandler:
 
     Private Function DrawingDoc_RenameItemNotify(ByVal EntityType As Integer, _
                                                    ByVal oldName As String, _
-                                                   ByVal NewName As String) As Integer
+                                                   ByVal NewName As String) As Integer Handles DrawingDoc.RenameItemNotify
 
         Return OnDocumentRenameItem(EntityType, oldName, NewName)
 
     End Function
 
     Private Function DrawingDoc_DeleteItemNotify(ByVal EntityType As Integer, _
-                                                   ByVal itemName As String) As Integer
+                                                   ByVal itemName As String) As Integer Handles DrawingDoc.DeleteItemNotify
 
         Return OnDocumentDeleteItem(EntityType, itemName)
 
     End Function
 
-    Private Function DrawingDoc_ModifyNotify() As Integer
+    Private Function DrawingDoc_ModifyNotify() As Integer Handles DrawingDoc.ModifyNotify
 
         Return OnDocumentModify()
 
     End Function
 
-    Private Function DrawingDoc_FileReloadNotify() As Integer
+    Private Function DrawingDoc_FileReloadNotify() As Integer Handles DrawingDoc.FileReloadNotify
 
         Return OnDocumentReload()
 
     End Function
 
-    Private Function DrawingDoc_FileSavePostNotify(ByVal saveType As Integer, ByVal FileName As String) As Integer
+    Private Function DrawingDoc_FileSavePostNotify(ByVal saveType As Integer, ByVal FileName As String) As Integer Handles DrawingDoc.FileSavePostNotify
 
         Return OnDocumentSave(saveType, FileName)
 
     End Function
 
-    Private Function DrawingDoc_DestroyNotify() As Integer
+    Private Function DrawingDoc_DestroyNotify() As Integer Handles DrawingDoc.DestroyNotify
 
         Return OnDocumentDestroy()
 

@@ -77,31 +77,31 @@ ErrorHandler:
     ''' <summary>
     ''' Each notification returns the base handler's result to the event source unchanged.
     ''' </summary>
-    Private Function PartDoc_AddItemNotify(ByVal EntityType As Integer, ByVal itemName As String) As Integer
+    Private Function PartDoc_AddItemNotify(ByVal EntityType As Integer, ByVal itemName As String) As Integer Handles PartDoc.AddItemNotify
         PartDoc_AddItemNotify = OnDocumentAddItem(EntityType, itemName)
     End Function
 
-    Private Function PartDoc_RenameItemNotify(ByVal EntityType As Integer, ByVal oldName As String, ByVal NewName As String) As Integer
+    Private Function PartDoc_RenameItemNotify(ByVal EntityType As Integer, ByVal oldName As String, ByVal NewName As String) As Integer Handles PartDoc.RenameItemNotify
         PartDoc_RenameItemNotify = OnDocumentRenameItem(EntityType, oldName, NewName)
     End Function
 
-    Private Function PartDoc_DeleteItemNotify(ByVal EntityType As Integer, ByVal itemName As String) As Integer
+    Private Function PartDoc_DeleteItemNotify(ByVal EntityType As Integer, ByVal itemName As String) As Integer Handles PartDoc.DeleteItemNotify
         PartDoc_DeleteItemNotify = OnDocumentDeleteItem(EntityType, itemName)
     End Function
 
-    Private Function PartDoc_ModifyNotify() As Integer
+    Private Function PartDoc_ModifyNotify() As Integer Handles PartDoc.ModifyNotify
         PartDoc_ModifyNotify = OnDocumentModify()
     End Function
 
-    Private Function PartDoc_FileReloadNotify() As Integer
+    Private Function PartDoc_FileReloadNotify() As Integer Handles PartDoc.FileReloadNotify
         PartDoc_FileReloadNotify = OnDocumentReload()
     End Function
 
-    Private Function PartDoc_FileSavePostNotify(ByVal saveType As Integer, ByVal FileName As String) As Integer
+    Private Function PartDoc_FileSavePostNotify(ByVal saveType As Integer, ByVal FileName As String) As Integer Handles PartDoc.FileSavePostNotify
         PartDoc_FileSavePostNotify = OnDocumentSave(saveType, FileName)
     End Function
 
-    Private Function PartDoc_DestroyNotify() As Integer
+    Private Function PartDoc_DestroyNotify() As Integer Handles PartDoc.DestroyNotify
         PartDoc_DestroyNotify = OnDocumentDestroy()
     End Function
 End Class

@@ -539,4 +539,30 @@ ErrHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
+
+    Public Sub SW_SetSummaryInfos(ByVal swDoc As SwModelDocWrapper, ByVal SummaryInfos As Object)
+        Dim InfoField As swSummInfoField_e
+
+        On Error GoTo ErrHandler
+        MyLogger.Start("")
+
+        ' SummaryInfos holds ten slots indexed by field, as SW_GetSummaryInfosFromPDM builds them.
+        ' A slot left Nothing is a field the record does not hold, and the model keeps its value.
+        If IsArray(SummaryInfos) Then
+            For InfoField = swSummInfoField_e.swSumInfoTitle To swSummInfoField_e.swSumInfoSaveDate2
+                If Not IsNothing(SummaryInfos(InfoField)) Then
+                    If swDoc.SummaryInfo(InfoField) <> SummaryInfos(InfoField) Then
+                        swDoc.SummaryInfo(InfoField) = SummaryInfos(InfoField)
+                        MyLogger.Info("ModelDoc2.SummaryInfo(" & InfoField.ToString & ") = " & SummaryInfos(InfoField))
+                    End If
+                End If
+            Next InfoField
+        End If
+
+        MyLogger.End("")
+        Exit Sub
+ErrHandler:
+        CommonHelperFuncs.CentralErrorHandler(True)
+        Resume Next
+    End Sub
 End Module
