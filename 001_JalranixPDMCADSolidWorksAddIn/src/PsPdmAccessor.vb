@@ -194,11 +194,10 @@ Err_:
         If Not IsNothing(Document) Then
             With Document.FileStatus
                 Select Case .StatusKey
-                    ' All ten listed statuses give False. Only a status outside this list gives
-                    ' True, and a Nothing document gives False.
-                    Case FileStatusKey.fsk_Checked_In_Consistent, FileStatusKey.fsk_Checked_In_with_Children, _
-                         FileStatusKey.fsk_Read_Only_File, FileStatusKey.fsk_Unmodified_Checked_Out_by_Current_User, _
-                         FileStatusKey.fsk_Checked_Out_by_Current_User, FileStatusKey.fsk_Corrupted_File, _
+                    ' The listed statuses give False: the vault holds a newer version, or the working
+                    ' file is no vault version at all. Checked in consistent and checked out by the
+                    ' current user give True, and a Nothing document gives False.
+                    Case FileStatusKey.fsk_Read_Only_File, FileStatusKey.fsk_Corrupted_File, _
                          FileStatusKey.fsk_File_Not_In_Vault, FileStatusKey.fsk_Unknown_File, _
                          FileStatusKey.fsk_Checked_Out_by_Another_User, FileStatusKey.fsk_Newer_File_In_Vault
                         IsLatestVersion_ = False
