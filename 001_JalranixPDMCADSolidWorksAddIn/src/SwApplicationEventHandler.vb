@@ -66,6 +66,14 @@ Error_Handler:
         Resume Next
 
     End Function
+
+    ''' <summary>
+    ''' Dropping the WithEvents field removes every Handles binding to its events.
+    ''' </summary>
+    Public Overrides Function DetachEventHandlers() As Boolean
+        SwAppEvents = Nothing
+        Return MyBase.DetachEventHandlers()
+    End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
     '
     ' SW-App Events Handling

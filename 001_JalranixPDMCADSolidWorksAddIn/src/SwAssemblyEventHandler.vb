@@ -44,6 +44,14 @@ Error_Handler:
         Resume Next
 
     End Function
+
+    ''' <summary>
+    ''' Dropping the WithEvents field removes every Handles binding to its events.
+    ''' </summary>
+    Public Overrides Function DetachEventHandlers() As Boolean
+        AssemblyDoc = Nothing
+        Return MyBase.DetachEventHandlers()
+    End Function
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
     Private Function ModuleErrorHandler() As Boolean
 

@@ -46,6 +46,14 @@ ErrorHandler:
         Resume Next
     End Function
 
+    ''' <summary>
+    ''' Dropping the WithEvents field removes every Handles binding to its events.
+    ''' </summary>
+    Public Overrides Function DetachEventHandlers() As Boolean
+        DrawingDoc = Nothing
+        Return MyBase.DetachEventHandlers()
+    End Function
+
 #End Region
 
 #Region " methods - sw event handlers "

@@ -38,6 +38,14 @@ ErrorHandler:
     End Function
 
     ''' <summary>
+    ''' Dropping the WithEvents field removes every Handles binding to its events.
+    ''' </summary>
+    Public Overrides Function DetachEventHandlers() As Boolean
+        PartDoc = Nothing
+        Return MyBase.DetachEventHandlers()
+    End Function
+
+    ''' <summary>
     ''' Unlike the wrapper's handler, this one refreshes nothing. It only decides between retrying
     ''' the failed statement and reporting the error centrally.
     ''' </summary>

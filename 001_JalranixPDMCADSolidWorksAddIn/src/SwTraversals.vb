@@ -89,15 +89,14 @@ Module SwTraversals
                 '---------------------------------------------------------------------------------------------------------------------------------------------------------------
 
                 If IsNothing(PDMDocument) Then
-                    ' A document not handed in by the caller has its existing child links cleared
-                    ' here, so the links added below replace them. A PDM document handed in keeps
-                    ' its links.
+                    ' A document not handed in by the caller is looked up here. Either way its
+                    ' existing child links are cleared, so the links added below replace them.
                     PDMDocument = PDM.GetDocument(FilePath)
-
-                    'Area zum Löschen bestehender Document Links
-                    PDM.ClearAllChildren(PDMDocument)
-                    '---------------------------------------------------------------------------------------------------------------------------------------------------------------
                 End If
+
+                'Area zum Löschen bestehender Document Links
+                PDM.ClearAllChildren(PDMDocument)
+                '---------------------------------------------------------------------------------------------------------------------------------------------------------------
 
                 ' IsKnownPDM holds the negation of PDM.IsKnown: True means the document is not
                 ' known to PDM.
@@ -336,12 +335,12 @@ ErrorHandler:
                 '--------------------------------------------------------------------------------------------------------------------------------------------
                 If IsNothing(PDMDocument) Then
                     ' As in TraversePart, a drawing whose PDM document is not handed in gets it
-                    ' looked up here and its child links cleared.
+                    ' looked up here; its child links are cleared either way.
                     PDMDocument = PDM.GetDocument(FilePath)
-                    'Area zum Löschen bestehender Document Links
-                    PDM.ClearAllChildren(PDMDocument)
-                    '-------------------------------
                 End If
+                'Area zum Löschen bestehender Document Links
+                PDM.ClearAllChildren(PDMDocument)
+                '-------------------------------
 
                 IsKnownPDM = Not PDM.IsKnown(PDMDocument)
 

@@ -222,7 +222,7 @@ namespace Jalranix.PDM.ProductstreamLibrary
             VaultRecord record = Record();
             if (record == null || record.CheckedOutBy != "")
                 return;
-            record.CopyLatestTo(WorkingFile);
+            record.CopyLatestTo(WorkingFile, false);
             record.CheckedOutBy = connection.User;
             record.Save();
             Changed();
@@ -235,7 +235,7 @@ namespace Jalranix.PDM.ProductstreamLibrary
             VaultRecord record = Record();
             if (record == null || !IsMe(record.CheckedOutBy))
                 return;
-            record.CopyLatestTo(WorkingFile);
+            record.CopyLatestTo(WorkingFile, true);
             record.CheckedOutBy = "";
             record.Save();
             Changed();
@@ -248,7 +248,7 @@ namespace Jalranix.PDM.ProductstreamLibrary
             VaultRecord record = Record();
             if (record == null || IsMe(record.CheckedOutBy))
                 return;
-            record.CopyLatestTo(WorkingFile);
+            record.CopyLatestTo(WorkingFile, true);
             Changed();
         }
 
@@ -256,7 +256,7 @@ namespace Jalranix.PDM.ProductstreamLibrary
         {
             VaultRecord record = Record();
             if (record != null && !File.Exists(WorkingFile))
-                record.CopyLatestTo(WorkingFile);
+                record.CopyLatestTo(WorkingFile, !IsMe(record.CheckedOutBy));
         }
 
         public void ShowHistory()

@@ -137,18 +137,19 @@ namespace Jalranix.PDM.ProductstreamLibrary
             return File.ReadAllBytes(workingFile).SequenceEqual(File.ReadAllBytes(LatestFile));
         }
 
-        // Writes the latest version over the working file where it differs; the file's read-only attribute stays as it was.
-        public void CopyLatestTo(string workingFile)
+        // Writes the latest version over the working file where it differs, and leaves the file
+        // read-only unless it is checked out to this user, as a vault client does.
+        public void CopyLatestTo(string workingFile, bool readOnly)
         {
-            if (File.Exists(workingFile) && MatchesLatest(workingFile))
-                return;
-            Directory.CreateDirectory(System.IO.Path.GetDirectoryName(workingFile));
-            FileAttributes attributes = File.Exists(workingFile) ? File.GetAttributes(workingFile) : FileAttributes.Normal;
-            if ((attributes & FileAttributes.ReadOnly) != 0)
-                File.SetAttributes(workingFile, attributes & ~FileAttributes.ReadOnly);
-            File.WriteAllBytes(workingFile, File.ReadAllBytes(LatestFile));
-            if ((attributes & FileAttributes.ReadOnly) != 0)
-                File.SetAttributes(workingFile, attributes);
+            if (File.Exists(workingFile))
+                File.SetAttributes(workingFile, File.GetAttributes(workingFile) & ~FileAttributes.ReadOnly);
+            if (!File.Exists(workingFile) || !MatchesLatest(workingFile))
+            {
+                Directory.CreateDirectory(System.IO.Path.GetDirectoryName(workingFile));
+                File.WriteAllBytes(workingFile, File.ReadAllBytes(LatestFile));
+            }
+            if (readOnly)
+                File.SetAttributes(workingFile, File.GetAttributes(workingFile) | FileAttributes.ReadOnly);
         }
 
         private static string JoinProperty(string[] property)

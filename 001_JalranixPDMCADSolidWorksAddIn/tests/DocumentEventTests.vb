@@ -1,0 +1,82 @@
+Imports Jalranix.PDM.CAD.SolidWorksAddIn
+
+Public Class DocumentEventTests
+    Private Shared Function Assembly(ByVal S As AddInSession) As String
+        S.WriteDoc("b.sldprt", "summary=Title;Bracket")
+        S.WriteDoc("c.sldprt", "summary=Title;Bolt")
+        S.WriteDoc("e.sldprt", "summary=Title;Nut")
+        S.WriteDoc("a.sldasm", "component=$b.sldprt", "component=$c.sldprt")
+        Return S.Win("a.sldasm")
+    End Function
+
+    <Fact>
+    Public Sub OpeningAnAssemblyShowsItsStructureWithVaultStates()
+        Using S As New AddInSession()
+            Dim Pane = S.Run("open " & Assembly(S), "pane")
+            Assert.Contains("a.sldasm  (Not in the vault)" & vbLf & "  b.sldprt  (Not in the vault)" & vbLf & "  c.sldprt  (Not in the vault)", Pane.Replace(vbCr, ""))
+            Assert.True(S.Host.App.Find(S.Win("a.sldasm")).HandlerCount > 0)
+            S.Run("new part " & S.Win("n.sldprt"), "activate " & S.Win("a.sldasm"), "activate " & S.Win("n.sldprt"))
+            Assert.True(S.Host.App.Find(S.Win("n.sldprt")).HandlerCount > 0)
+            Assert.Contains("n.sldprt", S.Run("pane"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SavingAsAnotherNameRebindsTheHandler()
+        Using S As New AddInSession()
+            S.Run("open " & Assembly(S), "saveas " & S.Win("z.sldasm"), "modify")
+            Dim Pane = S.Run("pane")
+            Assert.Contains("z.sldasm *", Pane)
+            Assert.DoesNotContain("a.sldasm", Pane)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EditsMarkTheRootDirtyAndRefreshThePane()
+        Using S As New AddInSession()
+            S.Run("open " & Assembly(S))
+            Dim Pane = S.Run("add " & S.Win("e.sldprt"), "pane")
+            Assert.Contains("a.sldasm *", Pane)
+            Assert.Contains("  e.sldprt", Pane)
+            S.Run("save", "delete e-1")
+            Pane = S.Run("pane")
+            Assert.Contains("a.sldasm *", Pane)
+            Assert.DoesNotContain("e.sldprt", Pane)
+            S.Run("save", "suppress c-1")
+            Assert.Contains("a.sldasm *", S.Run("pane"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheLastDocumentClosesEveryVaultDocument()
+        Using S As New AddInSession()
+            S.Run("open " & Assembly(S))
+            Dim PDM = PsPdmAccessor.GetPsPdmAccessor
+            Dim Before = PDM.GetDocument(S.Win("b.sldprt"))
+            Assert.Same(Before, PDM.GetDocument(S.Win("b.sldprt")))
+            S.Run("close")
+            Assert.NotSame(Before, PDM.GetDocument(S.Win("b.sldprt")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UnloadingRemovesMenusToolbarAndEveryHandler()
+        Dim S As New AddInSession()
+        S.Run("open " & Assembly(S))
+        Dim Doc = S.Host.App.Find(S.Win("a.sldasm"))
+        S.Host.Unload()
+        Assert.Empty(S.Host.App.Menus)
+        Assert.Empty(S.Host.App.Toolbars)
+        Assert.Equal(0, S.Host.App.HandlerCount)
+        Assert.Equal(0, Doc.HandlerCount)
+    End Sub
+
+    <Fact>
+    Public Sub AMissingFileGetsNoHandler()
+        Using S As New AddInSession()
+            S.Run("open " & S.Win("missing.sldprt"))
+            Assert.Empty(S.Host.App.Documents)
+            Assert.Equal(3, S.Host.App.HandlerCount)
+        End Using
+    End Sub
+End Class
