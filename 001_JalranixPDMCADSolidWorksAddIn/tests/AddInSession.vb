@@ -26,6 +26,15 @@ Public Class AddInSession
         File.WriteAllLines(Path.Combine(Folder, Name), Lines.Select(Function(l) l.Replace("$", Folder.Replace("/", "\") & "\")))
     End Sub
 
+    ''' <summary>An assembly a.sldasm of the parts b and c (c excluded from the BOM), and a part e beside them.</summary>
+    Public Function WriteAssembly() As String
+        WriteDoc("b.sldprt", "summary=Title;Bracket", "property=Material;Text;Steel")
+        WriteDoc("c.sldprt", "summary=Title;Bolt")
+        WriteDoc("e.sldprt", "summary=Title;Nut")
+        WriteDoc("a.sldasm", "component=$b.sldprt", "component=$c.sldprt;excluded", "property=Project;Text;P1")
+        Return Win("a.sldasm")
+    End Function
+
     ''' <summary>Runs the commands, answering the vault's dialogs from Answers, and returns all that was printed.</summary>
     Public Function Answer(ByVal Answers As String, ByVal ParamArray Commands() As String) As String
         Dim Out As New StringWriter

@@ -1,18 +1,10 @@
 Imports Jalranix.PDM.CAD.SolidWorksAddIn
 
 Public Class DocumentEventTests
-    Private Shared Function Assembly(ByVal S As AddInSession) As String
-        S.WriteDoc("b.sldprt", "summary=Title;Bracket")
-        S.WriteDoc("c.sldprt", "summary=Title;Bolt")
-        S.WriteDoc("e.sldprt", "summary=Title;Nut")
-        S.WriteDoc("a.sldasm", "component=$b.sldprt", "component=$c.sldprt")
-        Return S.Win("a.sldasm")
-    End Function
-
     <Fact>
     Public Sub OpeningAnAssemblyShowsItsStructureWithVaultStates()
         Using S As New AddInSession()
-            Dim Pane = S.Run("open " & Assembly(S), "pane")
+            Dim Pane = S.Run("open " & S.WriteAssembly(), "pane")
             Assert.Contains("a.sldasm  (Not in the vault)" & vbLf & "  b.sldprt  (Not in the vault)" & vbLf & "  c.sldprt  (Not in the vault)", Pane.Replace(vbCr, ""))
             Assert.True(S.Host.App.Find(S.Win("a.sldasm")).HandlerCount > 0)
             S.Run("new part " & S.Win("n.sldprt"), "activate " & S.Win("a.sldasm"), "activate " & S.Win("n.sldprt"))
@@ -24,7 +16,7 @@ Public Class DocumentEventTests
     <Fact>
     Public Sub SavingAsAnotherNameRebindsTheHandler()
         Using S As New AddInSession()
-            S.Run("open " & Assembly(S), "saveas " & S.Win("z.sldasm"), "modify")
+            S.Run("open " & S.WriteAssembly(), "saveas " & S.Win("z.sldasm"), "modify")
             Dim Pane = S.Run("pane")
             Assert.Contains("z.sldasm *", Pane)
             Assert.DoesNotContain("a.sldasm", Pane)
@@ -34,7 +26,7 @@ Public Class DocumentEventTests
     <Fact>
     Public Sub EditsMarkTheRootDirtyAndRefreshThePane()
         Using S As New AddInSession()
-            S.Run("open " & Assembly(S))
+            S.Run("open " & S.WriteAssembly())
             Dim Pane = S.Run("add " & S.Win("e.sldprt"), "pane")
             Assert.Contains("a.sldasm *", Pane)
             Assert.Contains("  e.sldprt", Pane)
@@ -50,7 +42,7 @@ Public Class DocumentEventTests
     <Fact>
     Public Sub ClosingTheLastDocumentClosesEveryVaultDocument()
         Using S As New AddInSession()
-            S.Run("open " & Assembly(S))
+            S.Run("open " & S.WriteAssembly())
             Dim PDM = PsPdmAccessor.GetPsPdmAccessor
             Dim Before = PDM.GetDocument(S.Win("b.sldprt"))
             Assert.Same(Before, PDM.GetDocument(S.Win("b.sldprt")))
@@ -62,7 +54,7 @@ Public Class DocumentEventTests
     <Fact>
     Public Sub UnloadingRemovesMenusToolbarAndEveryHandler()
         Dim S As New AddInSession()
-        S.Run("open " & Assembly(S))
+        S.Run("open " & S.WriteAssembly())
         Dim Doc = S.Host.App.Find(S.Win("a.sldasm"))
         S.Host.Unload()
         Assert.Empty(S.Host.App.Menus)
