@@ -354,7 +354,7 @@ L0:
             If IsNothing(SwDocument) Then
 
                 sExt = Mid(PsDocument.FileType, 2)
-                MySwType = SwFileFuncs.GetDocTypeByFileName(sExt)
+                MySwType = SwFileFuncs.GetDocTypeByExtension(sExt)
             Else
                 MySwType = SwDocument.Get_Type
             End If
@@ -522,7 +522,7 @@ L0:
             If Not MyIsUnknownDoc Then
                 If IsNothing(SwDocument) Then
 
-                    SwDocumentType = SwFileFuncs.GetDocTypeByFileName(Mid(PsDocument.FileType, 2))
+                    SwDocumentType = SwFileFuncs.GetDocTypeByExtension(Mid(PsDocument.FileType, 2))
                 Else
                     SwDocumentType = SwDocument.Get_Type
                 End If
@@ -598,7 +598,7 @@ L0:
             If Not MyIsUnknownDoc Then
                 If IsNothing(SwDocument) Then
 
-                    SwDocumentType = SwFileFuncs.GetDocTypeByFileName(Mid(PsDocument.FileType, 2))
+                    SwDocumentType = SwFileFuncs.GetDocTypeByExtension(Mid(PsDocument.FileType, 2))
                 Else
                     SwDocumentType = SwDocument.Get_Type
                 End If
@@ -679,7 +679,7 @@ L0:
                 If Not MyIsLatestVersion Then
                     If IsNothing(SwDocument) Then
 
-                        SwDocumentType = SwFileFuncs.GetDocTypeByFileName(Mid(PsDocument.FileType, 2))
+                        SwDocumentType = SwFileFuncs.GetDocTypeByExtension(Mid(PsDocument.FileType, 2))
                     Else
                         SwDocumentType = SwDocument.Get_Type
                     End If

@@ -52,6 +52,19 @@ Public Class DocumentEventTests
     End Sub
 
     <Fact>
+    Public Sub TheVaultClosingADocumentClosesItOnlyWhenClean()
+        Using S As New AddInSession()
+            S.Run("open " & S.WriteAssembly(), "modify")
+            Dim PDM = PsPdmAccessor.GetPsPdmAccessor
+            PDM.CloseDocument(PDM.GetDocument(S.Win("a.sldasm")))
+            Assert.NotNull(S.Host.App.Find(S.Win("a.sldasm")))
+            S.Run("save")
+            PDM.CloseDocument(PDM.GetDocument(S.Win("a.sldasm")))
+            Assert.Null(S.Host.App.Find(S.Win("a.sldasm")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub UnloadingRemovesMenusToolbarAndEveryHandler()
         Dim S As New AddInSession()
         S.Run("open " & S.WriteAssembly())

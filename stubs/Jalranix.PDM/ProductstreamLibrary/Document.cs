@@ -283,8 +283,9 @@ namespace Jalranix.PDM.ProductstreamLibrary
             if (closing)
                 return;
             closing = true;
-            Ask(DocumentClose);
-            connection.Forget(this);
+            if (!Cancelled(Ask(DocumentClose)))
+                connection.Forget(this);
+            closing = false;
         }
     }
 
