@@ -833,8 +833,9 @@ Friend Class SwDocumentPrint
                     End Select
 
                     ' An unsupported paper is only logged as a warning. The document is not
-                    ' printed and PrintDocument returns False.
-                    If PaperSizeToUse = 0 Then
+                    ' printed and PrintDocument returns False. Without a requested code, name or
+                    ' extent there is no paper to check, and the paper settings stay as they are.
+                    If PaperSizeToUse = 0 And (PaperSize_old > 0 Or PrinterPaperSizeName <> "" Or PaperWidth > 0 Or PaperLength > 0) Then
                         Msg = "PaperSize unsupported!" & vbTab & _
                               "PaperSizeName=""" & PrinterPaperSizeName & """" & vbTab & _
                               "PaperSizeConst=" & PaperSize_old & vbTab & _
@@ -1192,13 +1193,13 @@ error_handler:
                         Case AppPrintSetup.DwgGlobal
                             'global values for all sheets
                             If IsArray(ReadIniDefValues(PageSetupToUse)) Then
-                                ' Every global value overwrites the default, including Nothing for
-                                ' a missing key; array-valued items are skipped.
+                                ' Every global value given overwrites the default; a missing key
+                                ' (Nothing) keeps it, and array-valued items are skipped.
                                 For MyPrintOption = LBound(ReadIniDefValues(PageSetupToUse)) To UBound(ReadIniDefValues(PageSetupToUse))
                                     Select Case MyPrintOption
                                         Case 0 To AppPrintOptions.SheetNameExcludeString
                                             ReadItem = ReadIniDefValues(PageSetupToUse)(MyPrintOption)
-                                            If Not IsArray(ReadItem) Then
+                                            If Not IsArray(ReadItem) And Not IsNothing(ReadItem) Then
                                                 newSheetProperties(MyPrintOption) = ReadItem
                                             End If
                                     End Select
@@ -1378,11 +1379,14 @@ error_handler:
 
                     ' SheetPrintProcess is set only when at least one size section holds a value.
                     ' In that case each selected sheet is sorted under its size section or, if
-                    ' that section was dropped or is missing, under the global definition.
+                    ' that section was dropped or is missing, under the global definition. Each
+                    ' definition is a copy of the global values that starts without ranges and
+                    ' collects the pages of its own sheets.
                     If SheetPrintProcess Then
+                        newSheetProperties(AppPrintOptions.PageNumbersArray) = Nothing
                         For CurrentSheetNumber = LBound(MySheetNames) To UBound(MySheetNames)
                             CurrentSheetName = MySheetNames(CurrentSheetNumber)
-                            If IsPageInRanges(CurrentSheetNumber + 1, newSheetProperties(AppPrintOptions.PageNumbersArray)) Then
+                            If IsPageInRanges(CurrentSheetNumber + 1, PagesRanges) Then
                                 ' Activating each selected sheet in turn changes the drawing's
                                 ' current sheet, and the last one activated stays current.
                                 ' PrintDocument later reads the current sheet for PageSetupToUse
@@ -1398,7 +1402,7 @@ error_handler:
                                 PageSetupToUse = PageSizeToUse + 1
                                 If IsArray(ReadIniDefValues(PageSetupToUse)) Then
                                     If IsNothing(SheetPrintDefs(PageSetupToUse)) Then
-                                        SheetPrintDefs(PageSetupToUse) = newSheetProperties
+                                        SheetPrintDefs(PageSetupToUse) = newSheetProperties.Clone()
                                         For MyPrintOption = AppPrintOptions.PrinterName To AppPrintOptions.SheetNameExcludeString
                                             If Not IsNothing(ReadIniDefValues(PageSetupToUse)(MyPrintOption)) Then
                                                 SheetPrintDefs(PageSetupToUse)(MyPrintOption) = ReadIniDefValues(PageSetupToUse)(MyPrintOption)
@@ -1412,7 +1416,7 @@ error_handler:
                                 Else
                                     If IsNothing(SheetPrintDefs(AppPrintSetup.DwgGlobal)) Then
                                         'GlobalValues for ALL Sheets
-                                        SheetPrintDefs(AppPrintSetup.DwgGlobal) = newSheetProperties
+                                        SheetPrintDefs(AppPrintSetup.DwgGlobal) = newSheetProperties.Clone()
                                     End If
                                     AddPageToRanges( _
                                         CurrentSheetNumber + 1, _
@@ -1422,14 +1426,11 @@ error_handler:
                             End If
                         Next
                     Else
+                        ' The global definition prints all selected sheets with the ranges above.
                         If IsNothing(SheetPrintDefs(AppPrintSetup.DwgGlobal)) Then
                             'GlobalValues for ALL Sheets
                             SheetPrintDefs(AppPrintSetup.DwgGlobal) = newSheetProperties
                         End If
-                        AddPageToRanges( _
-                            CurrentSheetNumber + 1, _
-                            SheetPrintDefs(AppPrintSetup.DwgGlobal)(AppPrintOptions.PageNumbersArray) _
-                        )
                     End If
 
                     ' The display mode from the global definition is applied once to every view of
@@ -1570,10 +1571,12 @@ error_handler:
                                        ByVal DrawingFullName As String, _
                                        ByVal DrwViewDisplayMode As SwConst.swDisplayMode_e _
                                       )
-        ' Walks all views returned by GetFirstView and GetNextView and sets each to the given
-        ' display mode. ResultBool, and with it the logged success, reflects only the last view.
+        ' Walks all views returned by GetFirstView and GetNextView on each sheet in turn and sets
+        ' each to the given display mode; the sheet that was current is activated again at the end.
+        ' ResultBool, and with it the logged success, reflects only the last view.
         Dim DrwView As SldWorks.View
         Dim ResultBool As Boolean
+        Dim CurrentSheetName As String
 
         On Error GoTo error_handler
         MyLogger.Start("DrawingFullName=""" & DrawingFullName & """" & vbTab & _
@@ -1581,16 +1584,19 @@ error_handler:
                       )
 
         If Not Drawing Is Nothing Then
+            CurrentSheetName = DirectCast(Drawing.GetCurrentSheet(), SldWorks.Sheet).GetName()
+            For Each SheetName As String In Drawing.GetSheetNames()
+                Drawing.ActivateSheet(SheetName)
+                DrwView = DirectCast(Drawing.GetFirstView(), SldWorks.View)
 
-            DrwView = DirectCast(Drawing.GetFirstView(), SldWorks.View)
+                While Not DrwView Is Nothing
+                    Dim DrwViewName As String = DrwView.Name
+                    ResultBool = SetDrwViewDisplayMode(DrwView, DrwViewName, DrwViewDisplayMode)
 
-            While Not DrwView Is Nothing
-                Dim DrwViewName As String = DrwView.Name
-                ResultBool = SetDrwViewDisplayMode(DrwView, DrwViewName, DrwViewDisplayMode)
-
-                DrwView = DirectCast(DrwView.GetNextView(), SldWorks.View)
-            End While
-
+                    DrwView = DirectCast(DrwView.GetNextView(), SldWorks.View)
+                End While
+            Next
+            Drawing.ActivateSheet(CurrentSheetName)
         End If
 
 get_out:

@@ -361,9 +361,12 @@ namespace SwHost
             return Dependencies(doc, traverse);
         }
 
+        // Runs nothing: reports the call and answers whether the macro file exists.
         public bool RunMacro(string file, string moduleName, string procedureName)
         {
-            return !string.IsNullOrEmpty(file) && File.Exists(file);
+            bool found = !string.IsNullOrEmpty(file) && File.Exists(file);
+            Console.WriteLine((found ? "ran macro " : "macro not found: ") + file + " " + moduleName + "." + procedureName);
+            return found;
         }
     }
 }

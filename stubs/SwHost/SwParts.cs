@@ -331,7 +331,9 @@ namespace SwHost
                     sb.Append("page ").Append(page).Append(':');
                 sb.Append(", printer paper ").Append(ps.PrinterPaperSize).Append(", orientation ").Append(ps.Orientation == 1 ? "portrait" : "landscape")
                   .Append(", scale ").Append(ps.ScaleToFit ? "to fit" : printScale.ToString(System.Globalization.CultureInfo.InvariantCulture))
-                  .Append(", resolution ").Append(ps.Resolution).Append(", page setup ").Append(source).Append('\n');
+                  .Append(", resolution ").Append(ps.Resolution).Append(", page setup ").Append(source)
+                  .Append(", header \"").Append(ps.LeftHeader).Append('|').Append(ps.CenterHeader).Append('|').Append(ps.RightHeader)
+                  .Append("\", footer \"").Append(ps.LeftFooter).Append('|').Append(ps.CenterFooter).Append('|').Append(ps.RightFooter).Append("\"\n");
                 if (sheet != null)
                     foreach (var v in sheet.Views)
                         sb.Append("  view ").Append(v.Name).Append(" of ").Append(v.ModelPath).Append(", display mode ").Append(v.DisplayMode).Append('\n');
