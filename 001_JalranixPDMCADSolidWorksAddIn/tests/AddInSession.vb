@@ -31,7 +31,7 @@ Public Class AddInSession
         WriteDoc("b.sldprt", "summary=Title;Bracket", "property=Material;Text;Steel")
         WriteDoc("c.sldprt", "summary=Title;Bolt")
         WriteDoc("e.sldprt", "summary=Title;Nut")
-        WriteDoc("a.sldasm", "component=$b.sldprt", "component=$c.sldprt;excluded", "property=Project;Text;P1")
+        WriteDoc("a.sldasm", "component=$b.sldprt", "component=$c.sldprt;excluded", "property=Project;Text;P1", "summary=Title;Frame")
         Return Win("a.sldasm")
     End Function
 

@@ -181,6 +181,7 @@ Public Class VaultCommandTests
             S.Run("open " & S.Win("a.sldasm"))
             Dim A = S.Host.App.Active
             Assert.Contains(A.Properties, Function(p) p.Name = "Project" And p.Value = "P1")
+            Assert.Equal("Frame", A.Summary(0))
         End Using
     End Sub
 End Class
