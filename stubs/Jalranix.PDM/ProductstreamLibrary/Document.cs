@@ -109,7 +109,7 @@ namespace Jalranix.PDM.ProductstreamLibrary
         {
             if (subDocuments != null)
                 return;
-            subDocuments = new DocumentCollectionBase();
+            subDocuments = new DocumentCollectionBase(true);
             bomElements = new DocumentCollectionBase();
             summaryInformations = new PropertyCollectionBase();
             customProperties = new PropertyCollectionBase();

@@ -114,6 +114,13 @@ namespace Jalranix.PDM.TypeLibrary
     public class DocumentCollectionBase : IEnumerable<IDocument>
     {
         private readonly List<IDocument> items = new List<IDocument>();
+        private readonly bool distinct;
+
+        // A distinct collection (a document's sub-documents) holds each document once; a BOM may repeat one.
+        public DocumentCollectionBase(bool distinct = false)
+        {
+            this.distinct = distinct;
+        }
 
         public int Count { get { return items.Count; } }
 
@@ -124,7 +131,7 @@ namespace Jalranix.PDM.TypeLibrary
 
         public void Add(IDocument doc)
         {
-            if (doc != null)
+            if (doc != null && !(distinct && items.Contains(doc)))
                 items.Add(doc);
         }
 
