@@ -66,14 +66,15 @@ Public Class DocumentEventTests
 
     <Fact>
     Public Sub UnloadingRemovesMenusToolbarAndEveryHandler()
-        Dim S As New AddInSession()
-        S.Run("open " & S.WriteAssembly())
-        Dim Doc = S.Host.App.Find(S.Win("a.sldasm"))
-        S.Host.Unload()
-        Assert.Empty(S.Host.App.Menus)
-        Assert.Empty(S.Host.App.Toolbars)
-        Assert.Equal(0, S.Host.App.HandlerCount)
-        Assert.Equal(0, Doc.HandlerCount)
+        Using S As New AddInSession()
+            S.Run("open " & S.WriteAssembly())
+            Dim Doc = S.Host.App.Find(S.Win("a.sldasm"))
+            S.Host.Unload()
+            Assert.Empty(S.Host.App.Menus)
+            Assert.Empty(S.Host.App.Toolbars)
+            Assert.Equal(0, S.Host.App.HandlerCount)
+            Assert.Equal(0, Doc.HandlerCount)
+        End Using
     End Sub
 
     <Fact>
