@@ -35,6 +35,16 @@ Public Class AddInSession
         Return Win("a.sldasm")
     End Function
 
+    ''' <summary>Checks the document out in the vault as the user "other", then logs in again as "tester".</summary>
+    Public Sub CheckOutAsAnotherUser(ByVal Name As String)
+        Dim PDM = Jalranix.PDM.CAD.SolidWorksAddIn.PsPdmAccessor.GetPsPdmAccessor
+        Environment.SetEnvironmentVariable("PDM_USER", "other")
+        PDM.Connection.Connect(False)
+        PDM.GetDocument(Win(Name)).CheckOut()
+        Environment.SetEnvironmentVariable("PDM_USER", "tester")
+        PDM.Connection.Connect(False)
+    End Sub
+
     ''' <summary>Runs the commands, answering the vault's dialogs from Answers, and returns all that was printed.</summary>
     Public Function Answer(ByVal Answers As String, ByVal ParamArray Commands() As String) As String
         Dim Out As New StringWriter

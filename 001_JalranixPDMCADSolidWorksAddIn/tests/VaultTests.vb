@@ -28,11 +28,7 @@ Public Class VaultTests
             File.WriteAllText(Path.Combine(S.Folder, "p.sldprt"), "summary=Title;Old" & vbLf)
             Assert.False(PDM.IsLatestVersion(Doc))
 
-            Environment.SetEnvironmentVariable("PDM_USER", "other")
-            PDM.Connection.Connect(False)
-            PDM.GetDocument(S.Win("p.sldprt")).CheckOut()
-            Environment.SetEnvironmentVariable("PDM_USER", "tester")
-            PDM.Connection.Connect(False)
+            S.CheckOutAsAnotherUser("p.sldprt")
             Doc = PDM.GetDocument(S.Win("p.sldprt"))
             Assert.True(PDM.IsKnown(Doc))
             Assert.False(PDM.IsCheckedOutByMe(Doc))
