@@ -273,9 +273,10 @@ namespace Jalranix.PDM.ProductstreamLibrary
                 Console.WriteLine("PDM: checked out by " + record.CheckedOutBy);
         }
 
-        // The state is read from the vault and the working file on each access, so there is nothing cached to read again.
+        // The state is read from the vault and the working file on each access, so reading it again is telling that it changed.
         public void Refresh(bool all)
         {
+            Changed();
         }
 
         public void Close()
