@@ -44,21 +44,23 @@ public Class BitmapHandler
         Dim str As System.IO.Stream =
          assembly.GetManifestResourceStream(bitmapName)
 
-        Dim image As New Bitmap(str)
+        Dim image As Bitmap = Nothing
 
         Try
+            image = New Bitmap(str)
             image.Save(filename)
             CreateFileFromResourceBitmap = filename
             ' Only files that saved without error are tracked, so only those are deleted on
-            ' Dispose.
+            ' Dispose. The file of a failed read or save is deleted at once.
             files.Add(filename)
         Catch ex As Exception
             ' A failed save returns an empty string instead of throwing, so callers must check for
             ' "".
             CreateFileFromResourceBitmap = ""
             CreateFileFromResourceBitmap = ""
+            File.Delete(filename)
         Finally
-            image.Dispose()
+            If Not IsNothing(image) Then image.Dispose()
             assembly = Nothing
             str.Close()
             str = Nothing
@@ -78,6 +80,7 @@ public Class BitmapHandler
         Catch ex As Exception
             CreateFileFromResourceBitmap = ""
             CreateFileFromResourceBitmap = ""
+            File.Delete(filename)
         Finally
         End Try
 
@@ -90,7 +93,11 @@ public Class BitmapHandler
 
         Dim str As System.IO.Stream = assembly.GetManifestResourceStream(ResourceBitmapName)
 
-        CreateBitmapFromResource = New Bitmap(str)
+        ' A bitmap read from a stream needs the stream for its whole life, so a copy that does not
+        ' is returned and the stream can be closed.
+        Dim Source As New Bitmap(str)
+        CreateBitmapFromResource = New Bitmap(Source)
+        Source.Dispose()
 
         assembly = Nothing
         str.Close()

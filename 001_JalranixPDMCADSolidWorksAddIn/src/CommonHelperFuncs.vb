@@ -176,7 +176,7 @@ ErrorHandler:
     OutNames(0) = FullFileName
     If Count > 0 Then
       Index = 0
-      LastSlash = InStrRev(Trim(FullFileName), "\")
+      LastSlash = InStrRev(FullFileName, "\")
       If LastSlash > 0 Then
         If BSlash Then
           FilePath = Left(FullFileName, LastSlash)
@@ -244,7 +244,7 @@ ErrorHandler:
     Dim LastSlash As Integer
     On Error GoTo ErrorHandler
     MyLogger.Start("FullFileName=""" & FullFileName & """")
-    LastSlash = InStrRev(Trim(FullFileName), "\")
+    LastSlash = InStrRev(FullFileName, "\")
     ' An input with no backslash gives the whole string, and a trailing backslash gives "".
     GetFileName = Right(FullFileName, Len(FullFileName) - LastSlash)
     MyLogger.End("FileName=""" & GetFileName & """")
@@ -265,7 +265,7 @@ ErrorHandler:
     Dim LastSlash As Integer
     On Error GoTo ErrorHandler
     MyLogger.Start("FullFileName=""" & FullFileName & """")
-    LastSlash = InStrRev(Trim(FullFileName), "\")
+    LastSlash = InStrRev(FullFileName, "\")
     If BSlash Then
       ' With no backslash, Left with length 0 returns "".
       GetFilePath = Left(FullFileName, LastSlash)
@@ -430,7 +430,7 @@ ErrorHandler:
 
   ''' <summary>
   ''' Returns the first frame's method name that differs from IgnoreProcName, followed by "() ". The
-  ''' walk starts at frame 0, which is this method itself.
+  ''' walk starts at frame 1, the caller; frame 0 is this method itself.
   ''' </summary>
   Function GetCallingProcName(Optional ByVal IgnoreProcName As String = "") As String
     Dim fr As System.Diagnostics.StackFrame
@@ -442,7 +442,7 @@ ErrorHandler:
     On Error GoTo ErrorHandler
 
     Dim Frame As Integer
-    For Frame = 0 To st.FrameCount - 1
+    For Frame = 1 To st.FrameCount - 1
       fr = st.GetFrame(Frame)
       m = fr.GetMethod()
       If Not (m Is Nothing) Then
@@ -477,7 +477,8 @@ ErrorHandler:
     st = New Diagnostics.StackTrace
     On Error GoTo ErrorHandler
     Dim Frame As Integer
-    For Frame = 0 To st.FrameCount - 1
+    ' Frame 0 is this method itself, so the walk starts at its caller.
+    For Frame = 1 To st.FrameCount - 1
       fr = st.GetFrame(Frame)
       m = fr.GetMethod()
       If Not (m Is Nothing) Then
@@ -489,7 +490,7 @@ ErrorHandler:
         ProcName = m.Name
 
         ' With both names given, a frame is skipped when either its module or its method matches.
-        ' This method's own frame is therefore skipped whenever its module is the ignored one.
+        ' With neither given, the caller is returned.
         If IgnoreModuleName <> "" And IgnoreProcName <> "" Then
           If ModuleName <> IgnoreModuleName And ProcName <> IgnoreProcName Then
             Exit For
@@ -508,6 +509,8 @@ ErrorHandler:
           Else
             'Ignore this stack item and continue with next, etc...
           End If
+        Else
+          Exit For
         End If
       End If
     Next Frame
@@ -613,7 +616,7 @@ ErrorHandler:
     Else
       intermediateString = StringToUnQuote
     End If
-    If Left(intermediateString, 1) = """" Then
+    If Len(intermediateString) > 1 And Left(intermediateString, 1) = """" Then
       If Right(intermediateString, 1) = """" Then
         wasQuoted = True
       End If
@@ -710,8 +713,9 @@ ErrorHandler:
           EncloseCloseNextPos = 0
       End Select
     Loop Until WasNestedLevel = NestedLevel Or EncloseSearchPos > ExpressionLen
-    ' Success: Return EncloseClosePos
-    GetEncloseCharPair = EncloseCloseNextPos
+    ' Success: Return EncloseClosePos; a search that ran past the end with an opener left open
+    ' returns 0.
+    GetEncloseCharPair = IIf(WasNestedLevel = NestedLevel, EncloseCloseNextPos, 0)
 
 CleanUp:
     On Error Resume Next

@@ -1,4 +1,4 @@
-Imports Microsoft.VisualBasic
+﻿Imports Microsoft.VisualBasic
 Imports System
 Imports System.IO
 Imports System.Reflection
@@ -132,10 +132,10 @@ Err_:
                 MyFileStatus = .StatusKey.ToString
 
                 Select Case .StatusKey
-                    ' These four statuses count as checked out by the current user. Every other
+                    ' These three statuses count as checked out by the current user. Every other
                     ' status, and a Nothing document, gives False. fsk_Checked_In_with_Children is
-                    ' also in IsCheckedIn's list, so both methods return True for it.
-                    Case FileStatusKey.fsk_Checked_In_with_Children, FileStatusKey.fsk_Checked_Out_by_Current_User, _
+                    ' checked in: only a sub-document is checked out by this user.
+                    Case FileStatusKey.fsk_Checked_Out_by_Current_User, _
                          FileStatusKey.fsk_Corrupted_File, FileStatusKey.fsk_Unmodified_Checked_Out_by_Current_User
                         IsCheckedOutByMe_ = True
                 End Select

@@ -122,8 +122,9 @@ Exit_Renamed:
     MyLogger.End("IsAnyDocPDMUnKnown=" + CType(IsAnyDocPDMUnKnown, String) + ControlChars.Tab + "WritePropertiesToPDM=" + CType(WritePropertiesToPDM, String))
     Exit Function
 Err_Renamed:
+    ' Unlike the other handlers here, an error ends the import, which then reports failure.
     CentralErrorHandler(True)
-    Resume Next
+    Resume Exit_Renamed
   End Function
 
   ''' <summary>

@@ -365,7 +365,7 @@ L0:
                 ' saved with its references.
                 Case SwConst.swDocumentTypes_e.swDocASSEMBLY
                     'Remove the read-only attribute.
-                    MySetWritableAttributeSuccess = CommonHelperFuncs.SetReadOnlyAttribute(SwDocument.GetPathName, False)
+                    MySetWritableAttributeSuccess = CommonHelperFuncs.SetReadOnlyAttribute(PsDocument.FullName, False)
                     If Not IsNothing(SwDocument) Then
                         'For Assemblies do resolve all lightweight components 
                         MySaveReturn = DirectCast(SwDocument, SwAssemblyDocWrapper).ResolveAllLightWeightComponents(False)
@@ -1164,14 +1164,15 @@ L0:
             IsNotKnownFlag = Not PDM.IsKnown(PsDocument)
 
             ' An unknown document only needs the working-folder check. The check-out, check-in and
-            ' version states apply to known documents only.
+            ' version states apply to known documents only; a known one needs the working-folder
+            ' check too when unknown documents in its structure are to be added.
             If IsNotKnownFlag Then
                 IsInWorkingFolderFlag = PDM.IsInWorkingFolder(PsDocument)
             Else
                 IsCheckedOutByMeFlag = PDM.IsCheckedOutByMe(PsDocument)
                 IsCheckedInFlag = PDM.IsCheckedIn(PsDocument)
                 If AnyUnknownDocInStructure Then
-                    AnyUnknownDocInStructure = True
+                    IsInWorkingFolderFlag = PDM.IsInWorkingFolder(PsDocument)
                 End If
                 IsLatestVersionFlag = PDM.IsLatestVersion(PsDocument)
             End If

@@ -470,7 +470,7 @@ L0:
             ' Dont Dispose or destroy the control since not all info needed is available in the node
             ' So a full recreate of the control and all nodes wouldnot be possible
 
-            If DestroyAndCreate Then MyBrowser.ClearNodes()
+            If DestroyAndCreate And Not IsNothing(MyBrowser) Then MyBrowser.ClearNodes()
             ' Every caller in this file passes GetStructure True, so the record is rebuilt
             ' from the model structure on each refresh. This replaces whatever record
             ' GetDocument returned.

@@ -599,7 +599,7 @@ Friend Class SwDocumentPrint
                              PrintOrientation > 0, _
                              PaperSource > 0, _
                              PaperSizeToUse > 0, _
-                             Not IsNothing(PaperSizeName), _
+                             PaperSizeName <> "", _
                              PaperLength > 0, _
                              PaperWidth > 0, _
                              SetFullHeader, _
@@ -1831,15 +1831,16 @@ error_handler:
                                 ReDim Preserve Ranges(UBound(Ranges) + 1)
                                 For ArrayIndex_1 = UBound(Ranges) To LBound(Ranges) Step -1
                                     Select Case ArrayIndex_1
-                                        Case Page
+                                        Case ArrayIndex
                                             Ranges(ArrayIndex_1) = ArrayItem
                                             Exit For
 
-                                        Case Page + 1 To RangeEnd
+                                        Case ArrayIndex + 1 To UBound(Ranges)
                                             Ranges(ArrayIndex_1) = Ranges(ArrayIndex_1 - 1)
 
                                     End Select
                                 Next ArrayIndex_1
+                                Exit For
 
                         End Select
 
@@ -1981,6 +1982,7 @@ error_handler:
             Case SwConst.swDwgPaperSizes_e.swDwgPaperAsize, _
                  SwConst.swDwgPaperSizes_e.swDwgPaperBsize, _
                  SwConst.swDwgPaperSizes_e.swDwgPaperCsize, _
+                 SwConst.swDwgPaperSizes_e.swDwgPaperDsize, _
                  SwConst.swDwgPaperSizes_e.swDwgPaperEsize, _
                  SwConst.swDwgPaperSizes_e.swDwgPaperA4size, _
                  SwConst.swDwgPaperSizes_e.swDwgPaperA3size, _
@@ -2549,6 +2551,11 @@ error_handler:
                         PrinterError = "WinAPI function ""DeviceCapabilities"" failed on DC_MINEXTENT of """ & _
                             PrinterDeviceName & """." & vbTab & "LastDllError = " & Err.LastDllError
                         MyLogger.Info(PrinterError)
+                    Else
+                        ' The extent comes packed in the return value: the width in the low
+                        ' word, the length in the high word.
+                        GetSupportedPaperMinExtent.x = WinApiReturn And &HFFFF
+                        GetSupportedPaperMinExtent.y = WinApiReturn >> 16
                     End If
 
                     Exit For
@@ -2610,6 +2617,11 @@ error_handler:
                         PrinterError = "WinAPI function ""DeviceCapabilities"" failed on DC_MAXEXTENT of """ & _
                             PrinterDeviceName & """." & vbTab & "LastDllError = " & Err.LastDllError
                         MyLogger.Info(PrinterError)
+                    Else
+                        ' The extent comes packed in the return value: the width in the low
+                        ' word, the length in the high word.
+                        GetSupportedPaperMaxExtent.x = WinApiReturn And &HFFFF
+                        GetSupportedPaperMaxExtent.y = WinApiReturn >> 16
                     End If
                     Exit For
             End Select

@@ -772,6 +772,7 @@ ErrorHandler:
 
                         If SetReadOnlyIfNotCheckedOutByMe Then
                             PDMChildDocument = PDM.GetDocument(Config)
+                            SuspendReadOnlySettings = False
                             'Wenn es kein PDM File ist, muss immer Readonly Option wirksam sein -> also auch nicht verändern.
                             If IsNothing(PDMChildDocument) Then
                                 SuspendReadOnlySettings = True
@@ -846,10 +847,8 @@ ErrorHandler:
                                 ' For a part whose model is not loaded, swPart is Nothing and
                                 ' TraversePart returns without doing any work.
                                 Dim swPart As SwPartDocWrapper = Doc
-                                ' Parts are passed with CheckPDMKnown and CollectPDMDocs set to
-                                ' True and at the same Level. TraversePart therefore runs its PDM
-                                ' branch for them, whatever mode this call is in.
-                                TraversePart(swPart, PDMChildDocument, Level, True, True, IsAnyDocPDMUnKnown, WriteProperties, WriteBackPropertiesFromPDM, CheckSaveFlag, CheckReadOnlyState, SetReadOnlyState, SetReadOnlyAttributes, SetReadOnly, SetReadOnlyIfNotCheckedOutByMe, AnyStateChanged, AnyStateChangeFailed, AnyDocDirty)
+                                ' Parts are passed at the same Level, in the mode of this call.
+                                TraversePart(swPart, PDMChildDocument, Level, CheckPDMKnown, CollectPDMDocs, IsAnyDocPDMUnKnown, WriteProperties, WriteBackPropertiesFromPDM, CheckSaveFlag, CheckReadOnlyState, SetReadOnlyState, SetReadOnlyAttributes, SetReadOnly, SetReadOnlyIfNotCheckedOutByMe, AnyStateChanged, AnyStateChangeFailed, AnyDocDirty)
 
                             Case swDocumentTypes_e.swDocASSEMBLY
                                 ' Subassemblies recurse on the component itself, not on its
@@ -1194,7 +1193,7 @@ ErrorHandler:
                         path = CutInstanceNumber(path, True, StaticQuantifier)
                     End If
 
-                    If IsNothing(ser) Then
+                    If ser = "" Then
                         If Not IsNothing(KnownInternalDependencies) Then
                             For n = 0 To UBound(KnownInternalDependencies)
                                 ser = KnownInternalDependencies(n)(0)

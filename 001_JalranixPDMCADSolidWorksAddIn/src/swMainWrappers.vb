@@ -468,7 +468,7 @@ ErrorHandler:
 
     ''' <summary>
     ''' When there is no hosted document, this also returns 0, the same value the API uses for
-    ''' success.
+    ''' success. A call that raises an error returns -1.
     ''' </summary>
     Public Function ReloadOrReplace(ByVal SetReadOnly As Boolean, ByVal ReplaceFileName As String, ByVal DiscardChanges As Boolean) As Integer
         'Returns 0 if it is successful, otherwise it returns appropriate error code
@@ -487,6 +487,7 @@ ErrorHandler:
         If (ModuleErrorHandler() = True) Then
             Resume
         End If
+        lRet = -1
         Resume Next
     End Function
 

@@ -25,6 +25,13 @@ Friend Class TreeNode_Document
     ''' </summary>
     Private Shared MyLogger As ICADLog = CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType), CADLogger)
 
+    ''' <summary>The document this node shows.</summary>
+    Friend ReadOnly Property Document() As IDocument
+        Get
+            Return MyDocument
+        End Get
+    End Property
+
     Public Sub New(ByVal PDMDocument As IDocument, ByVal PDMConnection As IConnection, ByVal Callbacks As SwDocumentCallbacks, ByVal Level As Integer)
         Dim bIsDirty As Boolean
 
@@ -568,12 +575,13 @@ ErrHandler:
             With ParentNode.Nodes
                 Dim Callbacks As SwDocumentCallbacks
 
-                ' Nodes are matched to sub-documents by position only. For example, 3 nodes and 5
+                ' Nodes are matched to sub-documents by position. For example, 3 nodes and 5
                 ' sub-documents reuse nodes 0 to 2 and add 2 new ones, while 5 nodes and 3
-                ' sub-documents remove nodes 4 and 3. A reused node keeps the document and
-                ' callbacks it was created with.
+                ' sub-documents remove nodes 4 and 3. A node at a position that now holds another
+                ' document is removed, and a new node for that document takes its place.
                 For intIndex = 0 To MySubDocuments.Count - 1
                     SubDocument = MySubDocuments.Item(intIndex)
+                    If intIndex < .Count AndAlso Not CType(.Item(intIndex), TreeNode_Document).Document Is SubDocument Then .RemoveAt(intIndex)
                     Select Case intIndex
                         Case Is < .Count
                             ChildTreeNode = CType(.Item(intIndex), TreeNode_Document)
@@ -582,7 +590,7 @@ ErrHandler:
                             ' children of the root, and any level above 0 hides the refresh item.
                             Callbacks = MyAddIn.GetDocumentCallbacks(SubDocument)
                             ChildTreeNode = New TreeNode_Document(SubDocument, PDMConnection, Callbacks, Level)
-                            ParentNode.Nodes.Add(ChildTreeNode)
+                            ParentNode.Nodes.Insert(intIndex, ChildTreeNode)
                     End Select
                     ' Recursively call TraverstPDMDOcument function with each DOcument in SubDocuments collection in IDocument
                     TraversePdmDocument(SubDocument, ChildTreeNode, PDMConnection, Level + 1)

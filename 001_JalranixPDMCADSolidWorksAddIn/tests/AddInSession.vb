@@ -59,6 +59,18 @@ Public Class AddInSession
         Return Answer("", Commands)
     End Function
 
+    ''' <summary>Runs the commands and returns the errors the add-in logged meanwhile.</summary>
+    Public Function Errors(ByVal ParamArray Commands() As String) As String()
+        Dim Appender As New log4net.Appender.MemoryAppender
+        log4net.Config.BasicConfigurator.Configure(Appender)
+        Try
+            Run(Commands)
+            Return Appender.GetEvents().Where(Function(e) e.Level >= log4net.Core.Level.Error).Select(Function(e) e.RenderedMessage).ToArray()
+        Finally
+            log4net.LogManager.ResetConfiguration()
+        End Try
+    End Function
+
     ''' <summary>The enabled state of a menu item of the active document's menu, as `menus` prints it.</summary>
     Public Function Enabled(ByVal Item As String) As Boolean
         Dim Line = Run("menus").Split({vbLf}, StringSplitOptions.None).Single(Function(l) l.Trim().StartsWith(Item & " ["))

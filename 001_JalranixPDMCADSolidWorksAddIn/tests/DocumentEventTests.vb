@@ -36,6 +36,21 @@ Public Class DocumentEventTests
             Assert.DoesNotContain("e.sldprt", Pane)
             S.Run("save", "suppress c-1")
             Assert.Contains("a.sldasm *", S.Run("pane"))
+            S.Run("open " & S.Win("e.sldprt"), "modify")
+            Assert.Contains("e.sldprt *", S.Run("pane"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheParentsPaneShowsTheSubAssemblysNewStructure()
+        Using S As New AddInSession()
+            S.WriteAssembly()
+            S.WriteDoc("sub.sldasm", "component=$b.sldprt", "component=$c.sldprt")
+            S.WriteDoc("top.sldasm", "component=$sub.sldasm", "component=$e.sldprt")
+            S.Run("open " & S.Win("top.sldasm"), "activate " & S.Win("sub.sldasm"), "delete b-1", "activate " & S.Win("top.sldasm"))
+            Dim Pane = S.Run("pane").Replace(vbCr, "")
+            Assert.Contains("  sub.sldasm *  (Not in the vault)" & vbLf & "    c.sldprt  (Not in the vault)" & vbLf & "  e.sldprt", Pane)
+            Assert.DoesNotContain("b.sldprt", Pane)
         End Using
     End Sub
 

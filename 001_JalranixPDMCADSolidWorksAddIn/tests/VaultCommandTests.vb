@@ -34,6 +34,27 @@ Public Class VaultCommandTests
     End Sub
 
     <Fact>
+    Public Sub AddFilesStaysEnabledForPartsTheVaultDoesNotHold()
+        Using S As New AddInSession()
+            PDM.AddDocument(PDM.GetDocument(S.WriteAssembly()), False)
+            S.Run("open " & S.Win("a.sldasm"))
+            Assert.True(S.Enabled("Add Files"))
+            S.Run("menu Add Files")
+            Assert.True(PDM.IsCheckedIn(PDM.GetDocument(S.Win("b.sldprt"))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AddFilesFromThePaneOnASuppressedSubAssemblyRaisesNoError()
+        Using S As New AddInSession()
+            S.WriteAssembly()
+            S.WriteDoc("sub.sldasm", "component=$b.sldprt")
+            S.WriteDoc("top.sldasm", "component=$sub.sldasm;suppressed", "component=$c.sldprt")
+            Assert.Empty(S.Errors("open " & S.Win("top.sldasm"), "pane-menu sub.sldasm Add Files"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CheckOutMakesOnlyTheCheckedOutDocumentWritable()
         Using S As New AddInSession()
             S.Run("open " & S.WriteAssembly(), "menu Add Files", "menu Check Out")
@@ -44,6 +65,19 @@ Public Class VaultCommandTests
             Assert.True(S.Enabled("Check In"))
             Assert.True(S.Enabled("Undo Check Out"))
             Assert.False(S.Enabled("Check Out"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CheckOutSetsTheBasePartOfAComponentReadOnly()
+        Using S As New AddInSession()
+            S.WriteDoc("s.sldprt", "summary=Title;Stock")
+            S.WriteDoc("b.sldprt", "basepart=$s.sldprt")
+            S.WriteDoc("a.sldasm", "component=$b.sldprt")
+            S.Run("open " & S.Win("a.sldasm"), "menu Add Files")
+            File.SetAttributes(Path.Combine(S.Folder, "s.sldprt"), FileAttributes.Normal)
+            S.Run("menu Check Out")
+            Assert.True(ReadOnlyFile(S, "s.sldprt"))
         End Using
     End Sub
 
@@ -74,6 +108,18 @@ Public Class VaultCommandTests
             Dim A = Stored(S, "a.sldasm")
             Assert.Contains(A.CustomProperties.Cast(Of Jalranix.PDM.TypeLibrary.IProperty), Function(p) p.Name = "Project" And p.Value = "P2")
             Assert.Contains(A.SummaryInformations.Cast(Of Jalranix.PDM.TypeLibrary.IProperty), Function(p) p.Name = "Title")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CheckInLeavesTheRootReadOnlyWhileAPartStaysCheckedOut()
+        Using S As New AddInSession()
+            S.Run("open " & S.WriteAssembly(), "menu Add Files", "pane-menu b.sldprt Check Out", "menu Check Out", "menu Check In")
+            Assert.True(S.Host.App.Active.ReadOnly)
+            Assert.True(ReadOnlyFile(S, "a.sldasm"))
+            Assert.True(S.Enabled("Check Out"))
+            Assert.False(S.Enabled("Check In"))
+            Assert.False(S.Host.App.Find(S.Win("b.sldprt")).ReadOnly)
         End Using
     End Sub
 
@@ -130,6 +176,7 @@ Public Class VaultCommandTests
             Assert.False(Tree.Nodes(0).IsExpanded)
             S.Run("pane-menu a.sldasm Expand All")
             Assert.True(Tree.Nodes(0).IsExpanded)
+            Assert.Empty(S.Errors("pane-menu b.sldprt Check Out", "pane-menu b.sldprt Undo Check Out"))
         End Using
     End Sub
 
