@@ -185,23 +185,19 @@ ErrHandler:
                 Case 2
                     strItemName = SWADDIN_GUI_CMD_NAME_ADDFILES
                     strDisplayText = SWADDIN_GUI_CMD_NAME_ADDFILES
-                    strImageFileName = Bmp.CreateFileFromResourceBitmap("Jalranix.PDM.CAD.SolidWorksAddIn.AddFile.bmp")
-                    img = New Bitmap(strImageFileName)
+                    img = Bmp.CreateBitmapFromResource("Jalranix.PDM.CAD.SolidWorksAddIn.AddFile.bmp")
                 Case 3
                     strItemName = SWADDIN_GUI_CMD_NAME_CHECKIN
                     strDisplayText = SWADDIN_GUI_CMD_NAME_CHECKIN
-                    strImageFileName = Bmp.CreateFileFromResourceBitmap("Jalranix.PDM.CAD.SolidWorksAddIn.CheckIn.bmp")
-                    img = New Bitmap(strImageFileName)
+                    img = Bmp.CreateBitmapFromResource("Jalranix.PDM.CAD.SolidWorksAddIn.CheckIn.bmp")
                 Case 4
                     strItemName = SWADDIN_GUI_CMD_NAME_CHECKOUT
                     strDisplayText = SWADDIN_GUI_CMD_NAME_CHECKOUT
-                    strImageFileName = Bmp.CreateFileFromResourceBitmap("Jalranix.PDM.CAD.SolidWorksAddIn.CheckOut.bmp")
-                    img = New Bitmap(strImageFileName)
+                    img = Bmp.CreateBitmapFromResource("Jalranix.PDM.CAD.SolidWorksAddIn.CheckOut.bmp")
                 Case 5
                     strItemName = SWADDIN_GUI_CMD_NAME_UNDOCHECKOUT
                     strDisplayText = SWADDIN_GUI_CMD_NAME_UNDOCHECKOUT
-                    strImageFileName = Bmp.CreateFileFromResourceBitmap("Jalranix.PDM.CAD.SolidWorksAddIn.UndoCheckOut.bmp")
-                    img = New Bitmap(strImageFileName)
+                    img = Bmp.CreateBitmapFromResource("Jalranix.PDM.CAD.SolidWorksAddIn.UndoCheckOut.bmp")
                 Case 6
                     ' Separator
                 Case 7
