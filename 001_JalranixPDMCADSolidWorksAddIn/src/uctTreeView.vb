@@ -138,7 +138,6 @@ ErrHandler:
 
     Private Sub AddContextMenuStripItems()
         Dim img As System.Drawing.Bitmap = Nothing
-        Dim strImageFileName As String = ""
         Dim strItemName As String = ""
         Dim strDisplayText As String = ""
         Dim bIsEnabled As Boolean
@@ -171,7 +170,6 @@ ErrHandler:
             strDisplayText = ""
             bIsEnabled = False
             img = Nothing
-            strImageFileName = ""
             method = callbackMethod
             menuItem = Nothing
             tin = Nothing
