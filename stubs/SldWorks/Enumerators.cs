@@ -1,4 +1,4 @@
-// Stand-in for the CAD program's enumerator and element interfaces that the 002_SldWorks classes implement (types only).
+// Stand-in for the CAD program's enumerator and element interfaces that the classes in SldWorks/src implement (types only).
 namespace SldWorks
 {
     public interface IEnumCoEdges

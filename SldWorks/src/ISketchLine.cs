@@ -2,7 +2,7 @@ namespace SldWorks {
     using System.Runtime.InteropServices;
     
     
-    [System.Runtime.InteropServices.TypeLibTypeAttribute(((short)(4176)))]
+    [System.Runtime.InteropServices.TypeLibTypeAttribute(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable)]
     [System.Runtime.InteropServices.GuidAttribute("83A33DC1-27C5-11CE-BFD4-00400513BB57")]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface ISketchLine {
