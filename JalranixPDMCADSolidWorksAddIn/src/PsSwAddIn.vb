@@ -42,7 +42,7 @@ Public Class PsSwAddIn
     End Sub
 
     Public Function ConnectToSW(ByVal ThisSW As Object, ByVal Cookie As Integer) As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("Cookie=" & Cookie)
 
         ' AddinID and SwApp are set first because every later GUI and event call uses them.
@@ -81,13 +81,13 @@ Public Class PsSwAddIn
         Return True
 ' Reached only by an error jump, since the normal path returns first. Resume Next continues with
 ' the statement after the failing one, so one failing step does not stop the rest.
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Function
 
     Public Function DisconnectFromSW() As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
 
         ' Menus, toolbar and handlers are only removed when AddInCallbacks is set, matching the
@@ -108,7 +108,7 @@ L0:
 
         MyLogger.End("")
         Return True
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Function
@@ -127,7 +127,7 @@ L0:
 #Region "GUI Menue Code"
 
     Public Sub AddMenus()
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
 
         Dim BRET As Boolean
@@ -148,14 +148,14 @@ L0:
 
         MyLogger.End("")
         Exit Sub
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Sub
 
     Public Sub AddMenuItems(ByVal DocType As SwConst.swDocumentTypes_e)
         Dim imgFile As String = ""
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
 
         Dim BRET As Boolean
@@ -210,13 +210,13 @@ L0:
         BRET = SwApp.AddMenuItem3(DocType, AddinID, SwGlobals.SWADDIN_GUI_CMD_NAME_INFO & "@" & SwGlobals.SWADDIN_GUI_MENU_NAME, -1, "MenuItemShowInfoDialog_callback", "MenuItemShowInfoDialog_enable", SwGlobals.SWADDIN_GUI_CMD_DESC_INFO, imgFile)
         MyLogger.End("")
         Exit Sub
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Sub
 
     Public Sub RemoveMenus()
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
 
         Dim BRET As Boolean
@@ -228,7 +228,7 @@ L0:
 
         MyLogger.End("bRet=" & BRET)
         Exit Sub
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Sub
@@ -240,7 +240,7 @@ L0:
     Public Sub AddToolbar()
         Dim imgFileName As String = ""
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("ToolbarID=" & ToolbarID)
         Dim imgFileNameSmall As String = Bmp.CreateFileFromResourceBitmap("Jalranix.PDM.CAD.SolidWorksAddIn.ToolbarSmall.bmp")
         imgFileName = Bmp.CreateFileFromResourceBitmap("Jalranix.PDM.CAD.SolidWorksAddIn.ToolbarLarge.bmp")
@@ -251,13 +251,13 @@ L0:
 
         MyLogger.End("ToolbarID=" & ToolbarID)
         Exit Sub
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Sub
 
     Public Sub AddToolbarCommands()
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("ToolbarID=" & ToolbarID)
 
         Dim BRET As Boolean
@@ -276,13 +276,13 @@ L0:
 
         MyLogger.End("ToolbarID=" & ToolbarID)
         Exit Sub
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Sub
 
     Public Sub RemoveToolbar()
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
 
         Dim BRET As Boolean
@@ -290,7 +290,7 @@ L0:
 
         MyLogger.End("bRet=" & BRET)
         Exit Sub
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Sub
@@ -305,7 +305,7 @@ L0:
     ''' <remarks></remarks>
     Public Sub ShowInfoDialog()
         Dim BRET As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
 
         ' Both checks guard against the case where the connection is missing, for example after
@@ -318,7 +318,7 @@ L0:
 
         MyLogger.End("bRet=" & BRET)
         Exit Sub
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Sub
@@ -328,7 +328,7 @@ L0:
 #Region "SolidWorks Event Handler Management"
 
     Friend Sub AttachEventHandlers()
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
         Dim ModelDoc As SwModelDocWrapper
 
@@ -348,13 +348,13 @@ L0:
 
         MyLogger.End("")
         Exit Sub
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Sub
 
     Friend Sub DetachEventHandlers()
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
         Dim Handler As SwEventHandler
         Dim ModelDoc As SwModelDocWrapper
@@ -391,7 +391,7 @@ L0:
 
         MyLogger.End("")
         Exit Sub
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Sub
@@ -400,7 +400,7 @@ L0:
         Dim ModelDocHandler As SwDocumentEventHandler = Nothing
         Dim PDMDocument As Jalranix.PDM.TypeLibrary.IDocument = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
 
         If Not IsNothing(swModelDoc) Then
@@ -439,7 +439,7 @@ L0:
         MyLogger.End("")
         ' Returns Nothing when swModelDoc is Nothing or when a handler already exists.
         Return ModelDocHandler
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Function
@@ -450,7 +450,7 @@ L0:
         Dim pDrawHandler As SwDrawingEventHandler = Nothing
         Dim pHandler As SwDocumentEventHandler = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
 
         If IsNothing(swModelDoc) Then
@@ -485,13 +485,13 @@ L0:
 
         MyLogger.End("bRet=" & DetachModelDocEventHandler)
         Return DetachModelDocEventHandler
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Function
 
     Friend Function AttachAppEventHandler() As SwApplicationEventHandler
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
 
         If Not IsNothing(SwApp) Then
@@ -504,7 +504,7 @@ L0:
 
         MyLogger.End("")
         Return AppEventHandler
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Function
@@ -540,7 +540,7 @@ L0:
     Friend Function GetEventHandler(ByVal ModelDoc As SwModelDocWrapper) As SwDocumentEventHandler
         Dim EventHandler As SwDocumentEventHandler = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("IsNothing(ModelDoc)=" & IsNothing(ModelDoc))
         If Not IsNothing(ModelDoc) Then
             'Find the eventhandler associated with this modeldoc
@@ -576,7 +576,7 @@ L0:
         End If
         MyLogger.End("IsNothing(EventHandler)=" & IsNothing(EventHandler))
         Return EventHandler
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Function
@@ -585,7 +585,7 @@ L0:
     Friend Function GetEventHandler(ByVal PDMDocument As Jalranix.PDM.TypeLibrary.IDocument) As SwDocumentEventHandler
         Dim EventHandler As SwDocumentEventHandler = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("IsNothing(PDMDocument)=" & IsNothing(PDMDocument))
         If Not IsNothing(PDMDocument) Then
             'Find the eventhandler associated with this PDM document
@@ -616,7 +616,7 @@ L0:
         End If
         MyLogger.End("IsNothing(EventHandler)=" & IsNothing(EventHandler))
         Return EventHandler
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Function
@@ -624,7 +624,7 @@ L0:
     Friend Function ExistsEventHandler(ByVal ModelDoc As SwModelDocWrapper) As Boolean
         Dim eventhandler As SwDocumentEventHandler = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("IsNothing(ModelDoc)=" & IsNothing(ModelDoc))
 
         ' Found by comparing the underlying document, so the result does not depend on which
@@ -634,7 +634,7 @@ L0:
 
         MyLogger.End("Success=" & Success)
         Return Success
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Function
@@ -642,7 +642,7 @@ L0:
     Friend Function ExistsEventHandler(ByVal PDMDocument As Jalranix.PDM.TypeLibrary.IDocument) As Boolean
         Dim eventhandler As SwDocumentEventHandler = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("IsNothing(PDMDocument)=" & IsNothing(PDMDocument))
 
         eventhandler = GetEventHandler(PDMDocument)
@@ -650,7 +650,7 @@ L0:
 
         MyLogger.End("Success=" & Success)
         Return Success
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Function
@@ -659,7 +659,7 @@ L0:
         Dim DocumentEventHandler As SwDocumentEventHandler = Nothing
         GetDocumentCallbacks = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("IsNothing(PDMDocument)=" & IsNothing(PDMDocument))
 
         DocumentEventHandler = GetEventHandler(PDMDocument)
@@ -674,7 +674,7 @@ L0:
 
         MyLogger.End("IsNothing(DocumentCallbacks)=" & IsNothing(GetDocumentCallbacks))
         Return GetDocumentCallbacks
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Function
@@ -683,7 +683,7 @@ L0:
         Dim DocumentEventHandler As SwDocumentEventHandler = Nothing
         GetDocumentCallbacks = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("IsNothing(ModelDoc)=" & IsNothing(ModelDoc))
         DocumentEventHandler = GetEventHandler(ModelDoc)
@@ -694,7 +694,7 @@ L0:
         End If
         MyLogger.End("IsNothing(DocumentCallbacks)=" & IsNothing(GetDocumentCallbacks))
         Return GetDocumentCallbacks
-L0:
+ErrorHandler:
         CentralErrorHandler(True)
         Resume Next
     End Function

@@ -24,7 +24,7 @@ Module SwDocMainFuncs
         ' On error the handler logs through CentralErrorHandler, and Resume Next continues after
         ' the failing statement. A failure part-way through still reaches the End log and returns
         ' whatever OpenSuccess holds by then.
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("FullFileName=""" & FullFileName & """" _
                        & vbTab & "DocWasOpen=" & DocWasOpen)
@@ -75,7 +75,7 @@ Module SwDocMainFuncs
         Return OpenSuccess
 
 ' The handler sits after Return, so only an error reaches it.
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
@@ -88,7 +88,7 @@ L0:     CentralErrorHandler(True)
         Dim SwModelDoc As ModelDoc2 = Nothing
         Dim SwModelDocWrapper As SwModelDocWrapper = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("FullFileName=""" & FullFileName & """")
 
@@ -104,7 +104,7 @@ L0:     CentralErrorHandler(True)
         MyLogger.End("FullFileName=""" & FullFileName & """")
         Return SwModelDocWrapper
 
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
@@ -115,7 +115,7 @@ L0:     CentralErrorHandler(True)
         Dim SwModelDoc As ModelDoc2 = Nothing
         Dim SwModelDocWrapper As SwModelDocWrapper = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("FullFileName=""" & FullFileName & """")
 
         If (FullFileName <> "") Then
@@ -130,7 +130,7 @@ L0:     CentralErrorHandler(True)
         MyLogger.End("FullFileName=""" & FullFileName & """")
         Return SwModelDocWrapper
 
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
@@ -140,7 +140,7 @@ L0:     CentralErrorHandler(True)
         ' Declare Variables
         Dim SwModelDoc As ModelDoc2 = Nothing
         Dim SwModelDocWrapper As SwModelDocWrapper = Nothing
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("")
 
@@ -152,7 +152,7 @@ L0:     CentralErrorHandler(True)
         MyLogger.End("")
         Return SwModelDocWrapper
 
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
@@ -165,7 +165,7 @@ L0:     CentralErrorHandler(True)
         Dim SwModelDoc As ModelDoc2 = Nothing
         Dim SwModelDocWrapper As SwModelDocWrapper = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("IsNothing(Component)=" & IsNothing(Component))
 
         If Not IsNothing(Component) Then
@@ -182,7 +182,7 @@ L0:     CentralErrorHandler(True)
                      & vbTab & "IsNothing(ModelDoc)=" & IsNothing(SwModelDoc))
         Return SwModelDocWrapper
 
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
@@ -193,7 +193,7 @@ L0:     CentralErrorHandler(True)
         SW_ExcludeFromBOM = Nothing
         Dim ComponentName As String = "" ' Component2.Name2 (this is a readonly property of SolidWorks)
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("IsNothing(Component)=" & IsNothing(Component))
 
         ' For a missing component the result stays False, since Nothing converts to False for a
@@ -207,7 +207,7 @@ L0:     CentralErrorHandler(True)
                      & vbTab & "ExcludeFromBOM=" & SW_ExcludeFromBOM)
         Return SW_ExcludeFromBOM
 
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
@@ -217,7 +217,7 @@ L0:     CentralErrorHandler(True)
         Dim SwModelDoc As ModelDoc2 = Nothing
         Dim SwModelDocWrapper As SwModelDocWrapper = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
 
         SwModelDoc = SwGlobals.SwApp.ActiveDoc
@@ -228,7 +228,7 @@ L0:     CentralErrorHandler(True)
         MyLogger.End("")
         Return SwModelDocWrapper
 
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
@@ -238,7 +238,7 @@ L0:     CentralErrorHandler(True)
         Dim SwModelDoc As ModelDoc2 = Nothing
         Dim SwModelDocWrapper As SwModelDocWrapper = Nothing
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("FullFileName=""" & FullFileName & """" _
                        & vbTab & "Silent=" & Silent)
 
@@ -258,7 +258,7 @@ L0:     CentralErrorHandler(True)
                      & vbTab & "Errors=" & Errors)
         Return SwModelDocWrapper
 
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
@@ -267,7 +267,7 @@ L0:     CentralErrorHandler(True)
         Dim DocType As SwConst.swDocumentTypes_e
         Dim ModelDocWrapper As SwModelDocWrapper = Nothing
 
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
         MyLogger.Start("")
 
         If Not IsNothing(ModelDoc) Then
@@ -286,7 +286,7 @@ L0:     CentralErrorHandler(True)
         MyLogger.End("")
         Return ModelDocWrapper
 
-L1:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
@@ -309,7 +309,7 @@ L1:     CentralErrorHandler(True)
         Dim FileExts As String()
         Dim IDoc As IDocument
 
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
         MyLogger.Start("InsertNewDoc=" & InsertNewDoc)
 
         If Not IsNothing(TargetDocument) Then
@@ -406,20 +406,20 @@ L1:     CentralErrorHandler(True)
         End If
 ' Normal flow falls through to this label. After an error the handler resumes at the next line, so
 ' this log is also reached.
-L0:
+CleanUp:
         MyLogger.End("InsertDocFullName=""" & InsertDocFullName _
                      & """" & vbTab & "TargetDocFullName=""" & TargetDocFullName _
                      & """" & vbTab & "InsertSuccess=" & InsertSuccess)
         Return InsertSuccess
 
-L1:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
     ' this function returns SWs reload error.
     Public Function SW_ReloadOrReplaceDoc(ByVal ModelDoc As SwModelDocWrapper, ByVal LoadReadOnly As Boolean,
                            ByVal ReplaceFileName As String, ByVal DiscardChanges As Boolean) As SwConst.swComponentReloadError_e
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("ReplaceFileName=""" & ReplaceFileName & """" _
                        & vbTab & "LoadReadOnly=" & LoadReadOnly _
                        & vbTab & "DiscardChanges=" & DiscardChanges)
@@ -433,14 +433,14 @@ L1:     CentralErrorHandler(True)
         MyLogger.End("FileReloadErrors=" & SW_ReloadOrReplaceDoc.ToString())
         Return SW_ReloadOrReplaceDoc
 
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
     ' set the state of a solid works document
     Public Function SW_SetReadOnlyState(ByVal ModelDoc As SwModelDocWrapper, _
                                         ByVal SetReadOnly As Boolean) As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("SetReadOnly=" & SetReadOnly)
 
         ' With no document the result is False.
@@ -451,7 +451,7 @@ L0:     CentralErrorHandler(True)
         MyLogger.End("Success=" & SW_SetReadOnlyState)
         Return SW_SetReadOnlyState
 
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
@@ -469,7 +469,7 @@ L0:     CentralErrorHandler(True)
         DocumentFullName = ""
         RevNumber = ""
 
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
         MyLogger.Start("PublishFullName=""" & PublishFullName & """")
 
         If Not IsNothing(SwGlobals.SwApp) Then
@@ -524,7 +524,7 @@ L0:     CentralErrorHandler(True)
                      & vbTab & "RevisionNumber=" & RevNumber)
         Exit Sub
 
-L1:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Sub
 
@@ -541,7 +541,7 @@ L1:     CentralErrorHandler(True)
 
         PrintFullName = ""
 
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
         MyLogger.Start("DocToSaveAsName=""" & DocToSaveAsName _
                        & """" & vbTab & "SaveAsFullFileName=""" & SaveAsFullFileName & """")
 
@@ -564,17 +564,17 @@ L1:     CentralErrorHandler(True)
             End If
         End If
 
-L0:     On Error Resume Next
+CleanUp: On Error Resume Next
         MyLogger.End("DocToSaveAsName=""" & DocToSaveAsName _
                      & """" & vbTab & "PrintOutIniName=""" & PrintFullName _
                      & """" & vbTab & "PrintOutSuccess=" & IniExists)
         PrintOutDWF = IniExists
         Exit Function
 
-L1:     CentralErrorHandler(True)
-        ' An error jumps back to L0, which switches to Resume Next so the logging and return
+ErrorHandler: CentralErrorHandler(True)
+        ' An error jumps back to CleanUp, which switches to Resume Next so the logging and return
         ' cannot raise again. The result stays False unless printing had already succeeded.
-        GoTo L0
+        GoTo CleanUp
         Resume Next
     End Function
 
@@ -592,7 +592,7 @@ L1:     CentralErrorHandler(True)
         ' Initialize variable
         FullFileName = ""
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("FileSaveOptions=" & FileSaveOptions)
 
         If Not IsNothing(SwGlobals.SwApp) Then
@@ -630,13 +630,13 @@ L1:     CentralErrorHandler(True)
                      & "(=" & FileSaveWarning.ToString() & ")")
         Return SW_SaveDoc
 
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Function
 
     ' Close a solidworks document
     Public Sub SW_CloseDoc(ByRef DocName As String, Optional ByRef swDoc As SwModelDocWrapper = Nothing)
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("DocName=""" & DocName & """")
 
         If Not IsNothing(swDoc) Then
@@ -662,13 +662,13 @@ L0:     CentralErrorHandler(True)
         MyLogger.End("DocName=""" & DocName & """")
         Exit Sub
 
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Sub
 
     ' closes a document (VBA approach)
     Public Sub SW_QuitDoc(ByRef DocName As String, Optional ByRef swDoc As SwModelDocWrapper = Nothing)
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         MyLogger.Start("DocName=""" & DocName & """")
 
         If Not IsNothing(swDoc) Then
@@ -691,7 +691,7 @@ L0:     CentralErrorHandler(True)
         MyLogger.End("DocName=""" & DocName & """")
         Exit Sub
 
-L0:     CentralErrorHandler(True)
+ErrorHandler: CentralErrorHandler(True)
         Resume Next
     End Sub
 

@@ -47,7 +47,7 @@ Friend Class SwDocumentCallbacks : Inherits SwCallbacks
     Public Overloads Function Init(ByVal AddIn As PsSwAddIn, ByVal Model As SwModelDocWrapper, ByVal EventHandler As SwDocumentEventHandler, ByVal PDMDocument As Jalranix.PDM.TypeLibrary.IDocument) As Boolean
         ' On any error the central handler runs, then Resume Next carries on with the next
         ' statement. The function still returns True after a failure.
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("MyIsTerminated=" & MyIsTerminated)
 
@@ -75,7 +75,7 @@ Friend Class SwDocumentCallbacks : Inherits SwCallbacks
         MyLogger.End("FullName=""" & FullName & """" & vbTab & "Title=""" & Title & """" & vbTab & "MyIsTerminated=" & MyIsTerminated)
 
         Return True
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -279,7 +279,7 @@ L0:
     ''' connect fails, so they show the disconnected state.
     ''' </summary>
     Public Overrides Function DoOnMenuItemConnect() As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("PDM_Connected=" & PDM_Connected)
 
@@ -294,7 +294,7 @@ L0:
         MyLogger.End("PDM_Connected=" & PDM_Connected)
 
         Return PDM_Connected
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -305,7 +305,7 @@ L0:
     ''' True once the connection is down.
     ''' </summary>
     Public Overrides Function DoOnMenuItemDisConnect() As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("PDM_Connected=" & PDM_Connected)
 
@@ -319,7 +319,7 @@ L0:
         MyLogger.End("PDM_Connected=" & PDM_Connected)
 
         Return Not PDM_Connected
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -343,7 +343,7 @@ L0:
         Dim MySetReadOnlyStateSuccess As Boolean
         Dim MySetReadOnlyAttributeSuccess As Boolean
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("FullName=""" & FullName & """")
@@ -435,7 +435,7 @@ L0:
             & vbTab & "SetReadOnlyAttributeSuccess=" & MySetReadOnlyAttributeSuccess)
 
         Return MyAddFilesReturn
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -452,7 +452,7 @@ L0:
         Dim MySetReadOnlyStateSuccess As Boolean
         Const IsRoot As Boolean = True
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("FullName=""" & FullName & """")
@@ -493,7 +493,7 @@ L0:
 
         'If Checked Out by me return False else return True (as in OK Checked In)
         Return Not MyIsCheckedOutByMe
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -512,7 +512,7 @@ L0:
         Dim ReadWriteWhenCheckedOut As Boolean = True
         Const ReloadReplaced As Boolean = True
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("FullName=""" & FullName & """")
@@ -571,7 +571,7 @@ L0:
             & vbTab & "SwDocumentType=" & CInt(SwDocumentType) _
             & vbTab & "ReloadReturn=" & CInt(MyReloadReturn))
         Return MyIsCheckedOutByMe
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -588,7 +588,7 @@ L0:
         Dim MyReloadReturn As SwConst.swComponentReloadError_e
         Dim SetReadOnlyStateInStructureSuccess As Boolean
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("FullName=""" & FullName & """")
@@ -650,7 +650,7 @@ L0:
 
         'If Checked Out by me return False else return True (as in OK UndoChecked Out)
         Return Not MyIsCheckedOutByMe
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -666,7 +666,7 @@ L0:
         Dim MyIsUnknownDoc As Boolean
         Dim MyReloadReturn As SwConst.swComponentReloadError_e
 
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("FullName=""" & FullName & """")
@@ -724,7 +724,7 @@ L0:
             & vbTab & "ReloadReturn=" & CInt(MyReloadReturn))
 
         Return MyIsLatestVersion
-L1:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -733,7 +733,7 @@ L1:
     Public Overrides Function DoOnMenuItemOpenFile() As Boolean
         Dim MyOpenFileResult As Boolean
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("")
@@ -743,7 +743,7 @@ L1:
         MyLogger.End("Success=" & MyOpenFileResult)
 
         Return MyOpenFileResult
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -755,7 +755,7 @@ L0:
     Public Function DoOnMenuItemPlaceFile() As Boolean
         Dim MyPlaceFileResult As Boolean
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("FullName=""" & FullName & """")
@@ -768,7 +768,7 @@ L0:
         MyLogger.End("Success=" & MyPlaceFileResult)
 
         Return MyPlaceFileResult
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -778,7 +778,7 @@ L0:
     ''' Returns True whatever happens. Errors only reach the central handler.
     ''' </summary>
     Public Function DoOnMenuItemGotoWorkingFolder() As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("FullName=""" & FullName & """")
@@ -788,7 +788,7 @@ L0:
         MyLogger.End("FullName=""" & FullName & """")
 
         Return True
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -798,7 +798,7 @@ L0:
     ''' Returns True even when there is no vault document.
     ''' </summary>
     Public Function DoOnMenuItemShowHistory() As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("FullName=""" & FullName & """")
@@ -811,7 +811,7 @@ L0:
         MyLogger.End("")
 
         Return True
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -823,7 +823,7 @@ L0:
     Public Function DoOnMenuItemRefreshBrowser() As Boolean
         Dim MyReturnValue As Boolean
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("FullName=""" & FullName & """")
@@ -836,14 +836,14 @@ L0:
         MyLogger.End("Success=" & MyReturnValue)
 
         Return MyReturnValue
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
 
 
     Public Overrides Function DoOnMenuItemShowInfoDialog() As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("")
 
@@ -853,7 +853,7 @@ L0:
         MyLogger.End("")
 
         Return True
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -870,7 +870,7 @@ L0:
         Dim DocumentIsDirty As Boolean
         Dim SaveSuccess As Boolean
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("FullName=""" & FullName & """" & vbTab & "MyIsTerminated=" & MyIsTerminated)
@@ -918,7 +918,7 @@ L0:
             & vbTab & "MyIsTerminated=" & MyIsTerminated)
 
         Exit Sub
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Sub
@@ -955,7 +955,7 @@ L0:
         Dim SetReadOnlyStateSuccess As Boolean
         Dim SetReadOnlyAttributeSuccess As Boolean
 
-        On Error GoTo L2
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("FullName=""" & FullName & """" & vbTab & "MyIsTerminated=" & MyIsTerminated)
@@ -1045,7 +1045,7 @@ L0:
             & vbTab & "MyIsTerminated=" & MyIsTerminated)
 
         Exit Sub
-L2:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Sub
@@ -1057,7 +1057,7 @@ L2:
     ''' </summary>
     Private Sub PsDocument_GeneratePreview(ByVal FileName As String) Handles PsDocument.GeneratePreview
         'Output information
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("FileName=""" & FileName & """" & vbTab & "MyIsTerminated=" & MyIsTerminated)
 
@@ -1071,7 +1071,7 @@ L2:
         MyLogger.End("FileName=""" & FileName & """" & vbTab & "MyIsTerminated=" & MyIsTerminated)
 
         Exit Sub
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Sub
@@ -1086,7 +1086,7 @@ L0:
         Dim DocumentIsLoadReadOnly As Boolean
         Dim DocumentIsDirty As Boolean
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("FullName=""" & FullName & """" & vbTab & "MyIsTerminated=" & MyIsTerminated)
@@ -1126,7 +1126,7 @@ L0:
             & vbTab & "MyIsTerminated=" & MyIsTerminated)
 
         Exit Sub
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Sub
@@ -1144,7 +1144,7 @@ L0:
         Dim IsLatestVersionFlag As Boolean
         Dim IsInWorkingFolderFlag As Boolean
         Dim IsNotKnownFlag As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         'Output information
         MyLogger.Start("IsOnActiveDocChange=" & IsOnActiveDocChange _
@@ -1199,7 +1199,7 @@ L0:
         MyLogger.End("")
 
         Exit Sub
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Sub
@@ -1209,7 +1209,7 @@ L0:
     ''' Delegates to the document event handler and does nothing without one.
     ''' </summary>
     Public Sub RefreshBrowser(Optional ByVal DestroyAndCreate As Boolean = False, Optional ByVal GetStructure As Boolean = False)
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("DestroyAndCreate=" & DestroyAndCreate & vbTab & "GetStructure=" & GetStructure)
 
@@ -1221,7 +1221,7 @@ L0:
 
         Exit Sub
 
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
 

@@ -30,7 +30,7 @@ Friend Class SwDocumentEventHandler
     Public Overrides Function Init(ByVal AddIn As PsSwAddIn, ByVal EventsApp As SldWorks.SldWorks, ByVal Model As SwModelDocWrapper, ByVal PDMDocument As IDocument) As Boolean
         ' Any failing step is reported by the handler and then skipped. Execution goes on at
         ' the next statement, so Init still reaches Return True after an error.
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("MyIsTerminated=" & MyIsTerminated)
 
@@ -51,7 +51,7 @@ Friend Class SwDocumentEventHandler
 
 ' Reached only through On Error. Resume Next goes back to the statement after the one that failed,
 ' not to the end of the function.
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -89,24 +89,24 @@ L0:
     End Sub
 
     Public Overrides Function AttachEventHandlers() As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         ' Only logs and returns True. Nothing is attached or detached here.
         MyLogger.Start("FullName=""" & FullName & """" & vbTab & "Title=""" & Title & """" & vbTab & "MyIsTerminated=" & MyIsTerminated)
         MyLogger.End("FullName=""" & FullName & """" & vbTab & "Title=""" & Title & """" & vbTab & "MyIsTerminated=" & MyIsTerminated)
         Return (True)
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
 
     Public Overrides Function DetachEventHandlers() As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("FullName=""" & FullName & """" & vbTab & "Title=""" & Title & """" & vbTab & "MyIsTerminated=" & MyIsTerminated)
         MyLogger.End("FullName=""" & FullName & """" & vbTab & "Title=""" & Title & """" & vbTab & "MyIsTerminated=" & MyIsTerminated)
         Return (True)
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -175,7 +175,7 @@ L0:
     ' *****************************************************************************************************************************************************
 
     Public Function OnDocumentDestroy() As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("MyDocFullName=""" & MyDocFullName & """")
 
@@ -194,7 +194,7 @@ L0:
         ' is always 0 (S_OK).
         MyLogger.End("lRet=" & OnDocumentDestroy)
         Return (OnDocumentDestroy)
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -202,7 +202,7 @@ L0:
     ' Save command completed
     ' *****************************************************************************************************************************************************
     Public Function OnDocumentSave(ByVal saveType As Integer, ByVal FileName As String) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim ftype As SwConst.swFileSaveTypes_e
 
         MyLogger.Start("saveType=" & saveType.ToString & vbTab & "FileName=""" & FileName & """")
@@ -259,7 +259,7 @@ L0:
 
         MyLogger.End("lRet=" & OnDocumentSave & vbTab & "DocType=" & CType(MyDocType, Integer) & " (=" & MyDocType.ToString & ")" & vbTab & "DocTitle=""" & MyDocTitle & """" & vbTab & "DocFullName=""" & MyDocFullName & """")
         Return (OnDocumentSave)
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -268,7 +268,7 @@ L0:
     ' adding item Is not reversible, so always return S_OK here
     ' *****************************************************************************************************************************************************
     Public Function OnDocumentAddItem(ByVal EntityType As Integer, ByVal itemName As String) As Integer
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("")
 
@@ -303,7 +303,7 @@ L0:
 
         MyLogger.End("lRet=" & OnDocumentAddItem)
         Return (OnDocumentAddItem)
-L1:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -312,13 +312,13 @@ L1:
     ' renaming item Is not reversible, so always return S_OK here
     ' *****************************************************************************************************************************************************
     Public Function OnDocumentRenameItem(ByVal EntityType As Integer, ByVal oldName As String, ByVal NewName As String) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("")
 
         MyLogger.End("lRet=" & OnDocumentRenameItem)
         Return (OnDocumentRenameItem)
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -326,7 +326,7 @@ L0:
     ' delete item operation completed
     ' ********************************************************
     Public Function OnDocumentDeleteItem(ByVal EntityType As Integer, ByVal itemName As String) As Integer
-        On Error GoTo L2
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("")
 
@@ -351,7 +351,7 @@ L0:
 
         MyLogger.End("lRet=" & OnDocumentDeleteItem)
         Return (OnDocumentDeleteItem)
-L2:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -361,7 +361,7 @@ L2:
     ' ************************************************************************************************************************************************************
     Public Function OnDocumentStateChange(ByVal componentModel As Object, ByVal CompName As String, _
                                            ByVal oldCompState As Short, ByVal newCompState As Short) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim compStateOld As SwConst.swComponentSuppressionState_e
         Dim compStateNew As SwConst.swComponentSuppressionState_e
 
@@ -381,7 +381,7 @@ L2:
 
         MyLogger.End("")
         Return (OnDocumentStateChange)
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -389,7 +389,7 @@ L0:
     ' rebuild after modify command completed
     ' *****************************************************************************************************************************************************
     Public Function OnDocumentModify() As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("")
 
@@ -399,7 +399,7 @@ L0:
 
         MyLogger.End("lRet=" & OnDocumentModify)
         Return (OnDocumentModify)
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -409,13 +409,13 @@ L0:
     ' This is the default behavior when a part Is involved in a LargeDesignReview
     ' *****************************************************************************************************************************************************
     Public Function OnDocumentReload() As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         ' Only logs. It returns 0.
         MyLogger.Start("")
         MyLogger.End("lRet=" & OnDocumentReload)
         Return (OnDocumentReload)
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -424,7 +424,7 @@ L0:
     ' but the change was not an undoable operation
     ' *****************************************************************************************************************************************************
     Public Function OnDocumentDirty() As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim i As Integer
 
         MyLogger.Start("")
@@ -453,7 +453,7 @@ L0:
 
         MyLogger.End("lRet=" & OnDocumentDirty)
         Return (OnDocumentDirty)
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
@@ -461,7 +461,7 @@ L0:
     ' Methods
     ' *****************************************************************************************************************************************************
     Public Sub RefreshBrowser(Optional ByVal DestroyAndCreate As Boolean = False, Optional ByVal GetStructure As Boolean = False)
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("DestroyAndCreate=" & DestroyAndCreate & vbTab & "GetStructure=" & GetStructure & vbTab & "IsNothing(MyBrowser)=" & IsNothing(MyBrowser))
 
@@ -492,12 +492,12 @@ L0:
 
         MyLogger.End("IsNothing(MyBrowser)=" & IsNothing(MyBrowser))
         Exit Sub
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Sub
     Private Function CreateBrowserControl(ByVal ModelDoc As SwModelDocWrapper) As uctTreeView
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         MyLogger.Start("")
 
@@ -527,7 +527,7 @@ L0:
         MyLogger.End("")
         Return (CreateBrowserControl)
 
-L0:
+ErrorHandler:
         CommonHelperFuncs.CentralErrorHandler(True)
         Resume Next
     End Function
