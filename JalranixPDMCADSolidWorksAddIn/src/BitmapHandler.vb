@@ -12,10 +12,7 @@ Imports System.Reflection
 public Class BitmapHandler
     Implements IDisposable
 
-    ''' <summary>
-    ''' The cast to CADLogger holds because CADLogManager wraps every logger in a CADLogger.
-    ''' </summary>
-    Private Shared MyLogger As ICADLog =  CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType), CADLogger)
+    Private Shared MyLogger As ICADLog = CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
     Private files As ArrayList
 
     'Constructor just creates the arraylist

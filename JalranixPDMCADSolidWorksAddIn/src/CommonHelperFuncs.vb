@@ -3,7 +3,7 @@
 ''' Resume Next, so they return partial or default results instead of raising.
 ''' </summary>
 Friend Module CommonHelperFuncs
-  Private MyLogger As ICADLog = CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType), CADLogger)
+  Private MyLogger As ICADLog = CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
   ''' <summary>
   ''' RtlMoveMemory copies Length bytes from Source to Destination.
   ''' </summary>

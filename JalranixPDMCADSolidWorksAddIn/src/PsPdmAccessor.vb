@@ -12,7 +12,7 @@ Public Class PsPdmAccessor
     Private Shared MyPsPdmAccessor As PsPdmAccessor
     Private MyConnection As IConnection
 
-    Private Shared MyLogger As ICADLog = CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType), CADLogger)
+    Private Shared MyLogger As ICADLog = CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
 
     ''' <summary>
     ''' The connection class is loaded by reflection from a library in the same folder as this

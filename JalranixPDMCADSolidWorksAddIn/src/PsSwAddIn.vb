@@ -475,7 +475,7 @@ ErrorHandler:
             pDrawHandler = Nothing
             If Not IsNothing(pHandler) Then
                 ' Terminate runs after the type-specific detach, and the entry is removed last.
-                CType(pHandler, SwDocumentEventHandler).Terminate()
+                pHandler.Terminate()
                 pHandler = Nothing
             End If
             OpenDocs.Remove(swModelDoc)

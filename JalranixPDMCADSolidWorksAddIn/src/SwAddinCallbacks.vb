@@ -30,7 +30,7 @@ Public Class SwAddInCallbacks
     ''' Shared, so one logger serves all instances. DeclaringType resolves to this class, so entries
     ''' carry its name.
     ''' </summary>
-    Private Shared MyLogger As ICADLog = CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType), CADLogger)
+    Private Shared MyLogger As ICADLog = CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
     Friend Function Init(ByVal AddIn As PsSwAddIn, ByVal EventHandler As SwApplicationEventHandler) As Boolean
 

@@ -22,7 +22,7 @@ Friend Class SwApplicationEventHandler
     ''' </summary>
     Private WithEvents SwAppEvents As SldWorks.SldWorks = Nothing
     Private AnyFileOpenEventNotHandled As Boolean
-    Private Shared MyLogger As ICADLog = CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType), CADLogger)
+    Private Shared MyLogger As ICADLog = CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
 
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
     Public Overrides Function Init(ByVal AddIn As PsSwAddIn, ByVal EventsApp As SldWorks.SldWorks, ByVal Model As SwModelDocWrapper, ByVal PDMDocument As TypeLibrary.IDocument) As Boolean

@@ -18,7 +18,7 @@ Friend Class SwAssemblyDocWrapper
     Inherits SwModelDocWrapper 'reference interconnection (wrapper class at this step, in future the base wrapper class may be replaced)
 
 
-    Private Shared MyLogger As ICADLog = CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType), CADLogger)
+    Private Shared MyLogger As ICADLog = CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
 
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
     Public Sub New(ByVal AssemblyDoc As SldWorks.AssemblyDoc)

@@ -16,7 +16,7 @@ Friend Class SwAssemblyEventHandler
     ''' Set in Init from the wrapper. This is the WithEvents field for this assembly's events.
     ''' </summary>
     Private WithEvents AssemblyDoc As SldWorks.AssemblyDoc = Nothing
-    Private Shared MyLogger As ICADLog = CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType), CADLogger)
+    Private Shared MyLogger As ICADLog = CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
 
     ' --------------------------------------------------------------------------------------------------------------------------------------------------
     Public Overrides Function Init(ByVal AddIn As PsSwAddIn, ByVal EventsApp As SldWorks.SldWorks, ByVal Model As SwModelDocWrapper, ByVal PDMDocument As TypeLibrary.IDocument) As Boolean

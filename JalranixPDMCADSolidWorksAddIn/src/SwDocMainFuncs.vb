@@ -6,7 +6,7 @@ Imports Jalranix.PDM.TypeLibrary
 Imports SldWorks
 
 Module SwDocMainFuncs
-    Private MyLogger As ICADLog = DirectCast(CADLogManager.GetLogger(Reflection.MethodBase.GetCurrentMethod().DeclaringType), CADLogger)
+    Private MyLogger As ICADLog = CADLogManager.GetLogger(Reflection.MethodBase.GetCurrentMethod().DeclaringType)
     ' Track DWF Publisher Error
     Private DWFMsgDisplayed As Boolean = False
 

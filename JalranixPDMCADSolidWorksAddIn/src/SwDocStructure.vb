@@ -10,7 +10,7 @@ Friend Module SwDocStructure
   ''' <summary>
   ''' The logger is keyed to this module's type, found through reflection.
   ''' </summary>
-  Dim MyLogger As ICADLog = CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType), CADLogger)
+  Dim MyLogger As ICADLog = CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
 
   ''' <summary>
   ''' Builds document structure from a SW model doc.

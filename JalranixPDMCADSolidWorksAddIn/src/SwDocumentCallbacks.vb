@@ -1,5 +1,5 @@
 Friend Class SwDocumentCallbacks : Inherits SwCallbacks
-    Private Shared MyLogger As ICADLog = CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod.DeclaringType), CADLogger)
+    Private Shared MyLogger As ICADLog = CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod.DeclaringType)
 
     ''' <summary>
     ''' These three flags are Shared, so setting one through any instance changes what every

@@ -14,7 +14,7 @@ Friend Class SwDocumentEventHandler
     ''' The logger is named after this class, which is found by reflection so the name stays
     ''' right if the class is renamed.
     ''' </summary>
-    Private Shared MyLogger As ICADLog = CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod.DeclaringType), CADLogger)
+    Private Shared MyLogger As ICADLog = CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod.DeclaringType)
     Private SwDocumentCallbacks As SwDocumentCallbacks = Nothing
     Private MyDocType As SwConst.swDocumentTypes_e
     ''' <summary>
@@ -507,7 +507,7 @@ ErrorHandler:
         If Not IsNothing(ModelDoc) Then
             Dim pp As SwConst.swFeatMgrPane_e = SwConst.swFeatMgrPane_e.swFeatMgrPaneBottom
 
-            Dim MyModelView As SldWorks.ModelViewManager = CType(ModelDoc.ModelViewManager, SldWorks.ModelViewManager)
+            Dim MyModelView As SldWorks.ModelViewManager = ModelDoc.ModelViewManager
             If Not IsNothing(MyModelView) Then
                 ' The ProgID string must name the registered uctTreeView control, otherwise
                 ' the cast below fails. The pane is placed at the bottom of the design tree.

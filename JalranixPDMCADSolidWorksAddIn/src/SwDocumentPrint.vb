@@ -387,7 +387,6 @@ Friend Class SwDocumentPrint
 
         Dim dwNeeded As Int32 = Nothing
         Dim pInfo2 As IntPtr = IntPtr.Zero
-        Dim pInfoRetStruc As PRINTER_INFO_2
         Dim dwReturned As Int32 = Nothing
         ' The first GetPrinter call, with no buffer and size 0, fails with an insufficient-buffer
         ' error and only reports the needed byte count in dwNeeded, so its return value is not
@@ -407,9 +406,7 @@ Friend Class SwDocumentPrint
             ' PtrToStructure copies the string fields into managed strings, so they stay valid
             ' after the buffer is freed in Finally. pDevMode and pSecurityDescriptor point into
             ' that buffer and must not be used after this function returns.
-            Dim oPrinterStruc As Object = Marshal.PtrToStructure(pInfo2, GetType(PRINTER_INFO_2))
-            pInfoRetStruc = If(oPrinterStruc Is Nothing, Nothing, DirectCast(oPrinterStruc, PRINTER_INFO_2))
-            GetPrinterInfo = pInfoRetStruc
+            GetPrinterInfo = CType(Marshal.PtrToStructure(pInfo2, GetType(PRINTER_INFO_2)), PRINTER_INFO_2)
         Finally
             ' Finally runs on every path once the handle is open, including the throws above.
             ' FreeHGlobal with IntPtr.Zero, left when the size query failed, does nothing.

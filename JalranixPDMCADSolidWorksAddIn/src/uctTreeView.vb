@@ -23,7 +23,7 @@ Friend Class TreeNode_Document
     ''' DeclaringType of the running shared initializer is this class, so the logger is named after
     ''' it.
     ''' </summary>
-    Private Shared MyLogger As ICADLog = CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType), CADLogger)
+    Private Shared MyLogger As ICADLog = CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
 
     ''' <summary>The document this node shows.</summary>
     Friend ReadOnly Property Document() As IDocument
@@ -481,7 +481,7 @@ Public Class uctTreeView
 
     Private MyCallbacks As SwDocumentCallbacks
     Private MyAddIn As PsSwAddIn
-    Private Shared MyLogger As ICADLog = CType(CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType), CADLogger)
+    Private Shared MyLogger As ICADLog = CADLogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
 
 
     Public Sub New()

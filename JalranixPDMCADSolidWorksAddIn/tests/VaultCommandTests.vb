@@ -106,8 +106,8 @@ Public Class VaultCommandTests
             Assert.True(S.Enabled("Check Out"))
             Assert.Contains("version 2", S.Run("pane-menu a.sldasm Show History"))
             Dim A = Stored(S, "a.sldasm")
-            Assert.Contains(A.CustomProperties.Cast(Of Jalranix.PDM.TypeLibrary.IProperty), Function(p) p.Name = "Project" And p.Value = "P2")
-            Assert.Contains(A.SummaryInformations.Cast(Of Jalranix.PDM.TypeLibrary.IProperty), Function(p) p.Name = "Title")
+            Assert.Contains(A.CustomProperties, Function(p) p.Name = "Project" And p.Value = "P2")
+            Assert.Contains(A.SummaryInformations, Function(p) p.Name = "Title")
         End Using
     End Sub
 
