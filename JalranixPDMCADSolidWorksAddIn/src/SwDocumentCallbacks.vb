@@ -36,13 +36,13 @@ Friend Class SwDocumentCallbacks : Inherits SwCallbacks
     ''' Set in Init and overwritten by check-out, undo check-out and get-latest. BeforeWrite reads
     ''' it to skip drawings.
     ''' </summary>
-    Private SwDocumentType As SwConst.swDocumentTypes_e = 0
+    Private SwDocumentType As SwConst.swDocumentTypes_e = SwConst.swDocumentTypes_e.swDocNONE
     Private MyIsTerminated As Boolean = False ' Gets set to True in Terminate(). Checked in Callback functions.
 
 
     ''' <summary>
     ''' The CAD model, when given, wins over the vault document for type, path and title. If both
-    ''' are Nothing, the type stays 0 and the names stay "".
+    ''' are Nothing, the type stays swDocNONE and the names stay "".
     ''' </summary>
     Public Overloads Function Init(ByVal AddIn As PsSwAddIn, ByVal Model As SwModelDocWrapper, ByVal EventHandler As SwDocumentEventHandler, ByVal PDMDocument As Jalranix.PDM.TypeLibrary.IDocument) As Boolean
         ' On any error the central handler runs, then Resume Next carries on with the next

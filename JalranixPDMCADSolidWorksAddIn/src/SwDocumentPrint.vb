@@ -224,8 +224,8 @@ Friend Class SwDocumentPrint
 
     ''' <summary>
     ''' Indices into the 29-element option array (0 to 28) built from one INI section. The readers
-    ''' size that array with a literal 28 and their loops run up to SheetNameExcludeString, so a new
-    ''' option must go at the end and every such place must grow with it.
+    ''' size that array and run their loops up to SheetNameExcludeString, so a new option must go
+    ''' at the end.
     ''' </summary>
     Private Enum AppPrintOptions As Integer
         'Application-Printoptions
@@ -589,7 +589,9 @@ Friend Class SwDocumentPrint
                             ProcessBaseContainer = True
                     End Select
 
-                Case 1, 2, 3
+                Case SwConst.swPageSetupInUse_e.swPageSetupInUse_Application, _
+                     SwConst.swPageSetupInUse_e.swPageSetupInUse_Document, _
+                     SwConst.swPageSetupInUse_e.swPageSetupInUse_DrawingSheet
                     Select Case True
                         Case PrintScale > 0, _
                              PrintScaleToFit, _
@@ -775,15 +777,15 @@ Friend Class SwDocumentPrint
                 ' MyPrintPageSetup stays Nothing and all page setup edits are skipped, but the
                 ' document is still printed.
                 Select Case Math.Abs(PageSetupToUse)
-                    Case 1 'current
+                    Case SwConst.swPageSetupInUse_e.swPageSetupInUse_Application 'current
                         If Not PrintDoc_Extension Is Nothing Then
                             MyPrintPageSetup = PrintDoc_Extension.AppPageSetup
                         End If
 
-                    Case 2 'print
+                    Case SwConst.swPageSetupInUse_e.swPageSetupInUse_Document 'print
                         MyPrintPageSetup = CType(PrintDoc.PageSetup, SldWorks.PageSetup)
 
-                    Case 3 'general
+                    Case SwConst.swPageSetupInUse_e.swPageSetupInUse_DrawingSheet 'general
                         If Not PrintSheet Is Nothing Then
                             MyPrintPageSetup = CType(PrintSheet.PageSetup, SldWorks.PageSetup)
                         End If
@@ -1194,7 +1196,7 @@ error_handler:
                                 ' (Nothing) keeps it, and array-valued items are skipped.
                                 For MyPrintOption = LBound(ReadIniDefValues(PageSetupToUse)) To UBound(ReadIniDefValues(PageSetupToUse))
                                     Select Case MyPrintOption
-                                        Case 0 To AppPrintOptions.SheetNameExcludeString
+                                        Case AppPrintOptions.PrinterName To AppPrintOptions.SheetNameExcludeString
                                             ReadItem = ReadIniDefValues(PageSetupToUse)(MyPrintOption)
                                             If Not IsArray(ReadItem) And Not IsNothing(ReadItem) Then
                                                 newSheetProperties(MyPrintOption) = ReadItem
@@ -1220,7 +1222,7 @@ error_handler:
                             If IsArray(ReadIniDefValues(PageSetupToUse)) Then
                                 For MyPrintOption = LBound(ReadIniDefValues(PageSetupToUse)) To UBound(ReadIniDefValues(PageSetupToUse))
                                     Select Case MyPrintOption
-                                        Case 0 To AppPrintOptions.SheetNameExcludeString
+                                        Case AppPrintOptions.PrinterName To AppPrintOptions.SheetNameExcludeString
                                             ReadItem = ReadIniDefValues(PageSetupToUse)(MyPrintOption)
                                             If Not IsArray(ReadItem) Then
                                                 If Not IsNothing(ReadItem) Then
@@ -2708,9 +2710,8 @@ get_out:
                        "SectionName=""" & SectionName)
 
         If Not IsNothing(MyIni) Then
-            ReDim ResultPageSizeSection(0 To 13)      'AppPrintSetup
-            ' The literal 28 must match the last AppPrintOptions index.
-            ReDim ActSectionName(0 To 28)      'AppPrintOptions
+            ReDim ResultPageSizeSection(0 To AppPrintSetup.DwgPapersUserDefined)
+            ReDim ActSectionName(0 To AppPrintOptions.SheetNameExcludeString)
 
             ' [Nothing] is the default for a missing key and is turned into Nothing below, so a
             ' key present with an empty value stays "" and can still clear a setting. A key whose
@@ -2798,9 +2799,7 @@ get_out:
 
             If Not IsNothing(ActSectionFound) Then
 
-                ' Sized 0 to 13 to match AppPrintSetup; the literal must grow with that
-                ' enumeration.
-                ReDim ResultDrawingSheetFormatSize(0 To 13)
+                ReDim ResultDrawingSheetFormatSize(0 To AppPrintSetup.DwgPapersUserDefined)
                 For SheetItem = AppPrintSetup.DwgGlobal To AppPrintSetup.DwgPapersUserDefined
                     ActSectionText = "sw" & [Enum].GetName(SheetItem.GetType(), SheetItem)
 
@@ -2815,7 +2814,7 @@ get_out:
 
                                     ' A new array for each section keeps the slots from sharing
                                     ' one option array.
-                                    ReDim ActSectionName(0 To 28)      'AppPrintOptions
+                                    ReDim ActSectionName(0 To AppPrintOptions.SheetNameExcludeString)
 
                                     ActSectionName(AppPrintOptions.PrinterName) = MyIni.ReadString(ActSectionText, "Printer", "[Nothing]")
 

@@ -166,9 +166,9 @@ ErrHandler:
         MyLogger.Start("")
 
         If Not IsNothing(PDM_Properties) Then
-            ' The result is indexed directly by field value. Ten slots (0 to 9) rely on Title
-            ' through SaveDate2 having those values. Fields absent from the record stay Nothing.
-            ReDim SW_Properties(9)
+            ' The result is indexed directly by field value, one slot for each field from Title to
+            ' SaveDate2. Fields absent from the record stay Nothing.
+            ReDim SW_Properties(swSummInfoField_e.swSumInfoSaveDate2)
             For Each PdmProp In PDM_Properties
                 If Not IsNothing(PdmProp) Then
                     PropField = SW_GetSummaryInfoFieldByName(PdmProp.Name)
@@ -259,7 +259,7 @@ ErrHandler:
 
         ' Rows are indexed by field value, and the columns are name, type, value. This is the same
         ' layout SW_GetCustomProperties returns, so PDM_AddPropertiesFromSW can read both.
-        ReDim SW_Properties(9, 2)
+        ReDim SW_Properties(swSummInfoField_e.swSumInfoSaveDate2, 2)
 
         ' This iterates the enum numerically, so it is correct only while the ten fields form one
         ' contiguous run.
