@@ -60,7 +60,7 @@ Public Class CADLogger : Inherits PDMLogger : Implements ICADLog
 
     Private Function GetCallingFunction() As String
 
-        Dim callingAssembly As String = ""
+        Dim callingClass As String = ""
         Dim callingFunction As String = ""
 
         Try
@@ -81,14 +81,14 @@ Public Class CADLogger : Inherits PDMLogger : Implements ICADLog
                     ' With no reflected type there is no class name, so such a frame is never
                     ' skipped as CADLogger.
                     If mb.ReflectedType Is Nothing Then
-                        callingAssembly = ""
+                        callingClass = ""
                     Else
-                        callingAssembly = mb.ReflectedType.Name
+                        callingClass = mb.ReflectedType.Name
                     End If
 
                     callingFunction = mb.Name
 
-                    Select Case callingAssembly
+                    Select Case callingClass
                         Case "CADLogger"
                         Case Else
                             Select Case callingFunction

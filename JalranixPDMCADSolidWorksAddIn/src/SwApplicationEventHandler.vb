@@ -214,9 +214,9 @@ Error_Handler:
         Dim ActiveCadFileFullPath As String = ""
         Dim ActiveCadTitle As String = ""
         Dim DocumentEventHandler As SwDocumentEventHandler = Nothing
-        Dim bIsLightResolved As Boolean
-        Dim bIsPartialAssembly As Boolean = False
-        Dim bForceStructureResolution As Boolean = True
+        Dim bIsAnyDocPDMUnknown As Boolean
+        Dim bWritePropertiesToPDM As Boolean = False
+        Dim bWriteBackPropertiesFromPDM As Boolean = True
 
 
         On Error GoTo Error_Handler
@@ -265,22 +265,22 @@ Error_Handler:
             If (ActiveCadFileFullPath = "") Then 'Print Preview case v.2012
                 DocumentEventHandler.PDMDocument = Jalranix.PDM.CAD.SolidWorksAddIn.SwGlobals.PDM.GetDocument(ActiveCadTitle)
             ElseIf (IsNothing(DocumentEventHandler.PDMDocument)) Then
-                ' bForceStructureResolution is always True here, so every resolving branch forces
-                ' resolution.
-                DocumentEventHandler.PDMDocument = SwDocStructure.GetDocumentStructure(ActiveCadDoc, bIsLightResolved, bIsPartialAssembly, bForceStructureResolution)
+                ' bWriteBackPropertiesFromPDM is always True here, so every resolving branch
+                ' writes the vault's properties back into the model.
+                DocumentEventHandler.PDMDocument = SwDocStructure.GetDocumentStructure(ActiveCadDoc, bIsAnyDocPDMUnknown, bWritePropertiesToPDM, bWriteBackPropertiesFromPDM)
             ElseIf (DocumentEventHandler.PDMDocument.SubDocuments.Count = 0) Then
-                DocumentEventHandler.PDMDocument = SwDocStructure.GetDocumentStructure(ActiveCadDoc, bIsLightResolved, bIsPartialAssembly, bForceStructureResolution)
+                DocumentEventHandler.PDMDocument = SwDocStructure.GetDocumentStructure(ActiveCadDoc, bIsAnyDocPDMUnknown, bWritePropertiesToPDM, bWriteBackPropertiesFromPDM)
             ElseIf IsNothing(DocumentEventHandler.Browser) Then
-                DocumentEventHandler.PDMDocument = SwDocStructure.GetDocumentStructure(ActiveCadDoc, bIsLightResolved, bIsPartialAssembly, bForceStructureResolution)
+                DocumentEventHandler.PDMDocument = SwDocStructure.GetDocumentStructure(ActiveCadDoc, bIsAnyDocPDMUnknown, bWritePropertiesToPDM, bWriteBackPropertiesFromPDM)
             Else
                 'addinpanel is open already, Structure does not have to be resolved by addinpanel.show/refresh function
             End If
 
             ' Runs after the structure step, so the refresh and the enable pass follow the
-            ' PDMDocument just assigned. bIsLightResolved can only have changed on the three
+            ' PDMDocument just assigned. bIsAnyDocPDMUnknown can only have changed on the three
             ' resolving branches; otherwise False is passed.
             Call DocumentEventHandler.RefreshBrowser(False, False)
-            DocumentEventHandler.Callbacks.RefreshGUI_EnabledStatus(True, False, bIsLightResolved)
+            DocumentEventHandler.Callbacks.RefreshGUI_EnabledStatus(True, False, bIsAnyDocPDMUnknown)
 
         End If
 

@@ -15,7 +15,7 @@ Module SwDocMainFuncs
 
         ' Declare variables
         Dim DocType As SwConst.swDocumentTypes_e
-        Dim OpenSuccess As SwModelDocWrapper
+        Dim OpenedDoc As SwModelDocWrapper
         Dim LoadErrors As SwConst.swFileLoadError_e
         Dim LoadWarnings As SwConst.swFileLoadWarning_e
         Dim OpenOptions As SwConst.swOpenDocOptions_e
@@ -23,7 +23,7 @@ Module SwDocMainFuncs
 
         ' On error the handler logs through CentralErrorHandler, and Resume Next continues after
         ' the failing statement. A failure part-way through still reaches the End log and returns
-        ' whatever OpenSuccess holds by then.
+        ' whatever OpenedDoc holds by then.
         On Error GoTo ErrorHandler
 
         MyLogger.Start("FullFileName=""" & FullFileName & """" _
@@ -45,10 +45,10 @@ Module SwDocMainFuncs
 
         If (FullFileName <> "") Then
             'Check whether the file is already open in Solidworks
-            OpenSuccess = SW_GetOpenDocumentByName(FullFileName)
+            OpenedDoc = SW_GetOpenDocumentByName(FullFileName)
             ' A document already open is reused rather than opened again, and DocWasOpen tells the
             ' caller not to close it.
-            If IsNothing(OpenSuccess) Then
+            If IsNothing(OpenedDoc) Then
                 ' -- If not, then open it
                 DocType = GetDocTypeByFileName(FullFileName)
 
@@ -60,19 +60,19 @@ Module SwDocMainFuncs
                         OpenOptions = SwConst.swOpenDocOptions_e.swOpenDocOptions_ReadOnly
                     End If
                 End If
-                OpenSuccess = SW_OpenDoc6(FullFileName, DocType, OpenOptions, "", LoadErrors, LoadWarnings)
+                OpenedDoc = SW_OpenDoc6(FullFileName, DocType, OpenOptions, "", LoadErrors, LoadWarnings)
             Else
                 ' DocWasOpen is only ever set to True here. The caller's variable must start False
                 ' for a False result to mean this call opened the file.
                 DocWasOpen = True
             End If
         Else
-            OpenSuccess = Nothing
+            OpenedDoc = Nothing
         End If
 
         MyLogger.End("FullFileName=""" & FullFileName & """" _
                      & vbTab & "DocWasOpen=" & DocWasOpen)
-        Return OpenSuccess
+        Return OpenedDoc
 
 ' The handler sits after Return, so only an error reaches it.
 ErrorHandler: CentralErrorHandler(True)
@@ -533,10 +533,10 @@ ErrorHandler: CentralErrorHandler(True)
                                 ByVal FileOpenOptions As SwConst.swOpenDocOptions_e, ByVal Config As String,
                                 ByVal SaveAsFullFileName As String) As Boolean
         Dim DocPrint As New SwDocumentPrint()
-        Dim IniExists As Boolean
+        Dim PrintOutSuccess As Boolean
         Dim PrintFullName As String
         ' The ini file is looked for in the folder of the add-in assembly itself.
-        Dim IniFile As IO.FileInfo = New IO.FileInfo(System.Reflection.Assembly.GetExecutingAssembly().Location)
+        Dim AssemblyFile As IO.FileInfo = New IO.FileInfo(System.Reflection.Assembly.GetExecutingAssembly().Location)
         Dim ALocation As String = ""
 
         PrintFullName = ""
@@ -552,14 +552,14 @@ ErrorHandler: CentralErrorHandler(True)
             End If
         End If
 
-        ALocation = IniFile.DirectoryName
+        ALocation = AssemblyFile.DirectoryName
         If ALocation <> "" Then
             If Directory.Exists(ALocation) Then
                 PrintFullName = FormatFilePath(ALocation, True) & "PrintDWF.ini"
                 ' Without PrintDWF.ini nothing is printed, and the function returns False.
                 If File.Exists(PrintFullName) Then
                     ' -- Get the dwg information from a .ini file
-                    IniExists = DocPrint.PrintDocByIniDefs(DocToSaveAs, DocToSaveAsName, PrintFullName, SaveAsFullFileName)
+                    PrintOutSuccess = DocPrint.PrintDocByIniDefs(DocToSaveAs, DocToSaveAsName, PrintFullName, SaveAsFullFileName)
                 End If
             End If
         End If
@@ -567,8 +567,8 @@ ErrorHandler: CentralErrorHandler(True)
 CleanUp: On Error Resume Next
         MyLogger.End("DocToSaveAsName=""" & DocToSaveAsName _
                      & """" & vbTab & "PrintOutIniName=""" & PrintFullName _
-                     & """" & vbTab & "PrintOutSuccess=" & IniExists)
-        PrintOutDWF = IniExists
+                     & """" & vbTab & "PrintOutSuccess=" & PrintOutSuccess)
+        PrintOutDWF = PrintOutSuccess
         Exit Function
 
 ErrorHandler: CentralErrorHandler(True)

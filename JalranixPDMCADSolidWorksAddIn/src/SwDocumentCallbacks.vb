@@ -336,7 +336,7 @@ ErrorHandler:
         Dim MyIsUnKnownDoc As Boolean
         Dim MyIsCheckedOutByMe As Boolean
         Dim MyIsInWorkingFolder As Boolean
-        Dim MySaveReturn As SwConst.swComponentResolveStatus_e
+        Dim MyResolveReturn As SwConst.swComponentResolveStatus_e
         Dim MySaveSuccess As Boolean
         Const IsRoot As Boolean = True
         Dim MySetWritableAttributeSuccess As Boolean
@@ -368,7 +368,7 @@ ErrorHandler:
                     MySetWritableAttributeSuccess = CommonHelperFuncs.SetReadOnlyAttribute(PsDocument.FullName, False)
                     If Not IsNothing(SwDocument) Then
                         'For Assemblies do resolve all lightweight components 
-                        MySaveReturn = DirectCast(SwDocument, SwAssemblyDocWrapper).ResolveAllLightWeightComponents(False)
+                        MyResolveReturn = DirectCast(SwDocument, SwAssemblyDocWrapper).ResolveAllLightWeightComponents(False)
                     End If
             End Select
 
@@ -426,7 +426,7 @@ ErrorHandler:
         MyLogger.End("AddFilesSuccess=" & MyAddFilesReturn _
             & vbTab & "DocType=" & MySwType.ToString _
             & vbTab & "SetWritableAttributeSuccess=" & MySetWritableAttributeSuccess _
-            & vbTab & "ResolveAllLightWeightComponents=" & MySaveReturn.ToString _
+            & vbTab & "ResolveAllLightWeightComponents=" & MyResolveReturn.ToString _
             & vbTab & "SaveSuccess=" & MySaveSuccess _
             & vbTab & "IsUnKnownDoc=" & MyIsUnKnownDoc _
             & vbTab & "IsCheckedOutByMe=" & MyIsCheckedOutByMe _

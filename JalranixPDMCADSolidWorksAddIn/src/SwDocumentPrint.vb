@@ -497,7 +497,7 @@ Friend Class SwDocumentPrint
         Dim PaperSizeName As String
         Dim Msg As String
         Dim PaperSize_old As PrinterPaperSizes
-        Dim PrintServerName As Object = Nothing
+        Dim PrinterNames As Object = Nothing
 
         MyPrintPageArray = Nothing
         PaperSizeName = ""
@@ -679,7 +679,7 @@ Friend Class SwDocumentPrint
                 ' collected for the list shown when none matches.
                 For Each ActPrinterSettings In SwGlobals.Printers
                     ActPrinterName = ActPrinterSettings.PrinterName
-                    Call AddItemToArray(PrintServerName, ActPrinterName)
+                    Call AddItemToArray(PrinterNames, ActPrinterName)
                     Select Case UCase(ActPrinterName)
                         Case UCase(PrinterName)
 
@@ -758,8 +758,8 @@ Friend Class SwDocumentPrint
                               InfoCrLf & _
                               SwGlobals.SWADDIN_PRINT_DOCUMENT_TEXT_10 & InfoCrLf
 
-                        For PrinterNumber = LBound(PrintServerName) To UBound(PrintServerName)
-                            Msg = Msg & InfoCrLf & """" & CStr(PrintServerName(PrinterNumber)) & """"
+                        For PrinterNumber = LBound(PrinterNames) To UBound(PrinterNames)
+                            Msg = Msg & InfoCrLf & """" & CStr(PrinterNames(PrinterNumber)) & """"
                         Next
 
                 End Select
@@ -1655,9 +1655,9 @@ error_handler:
 
         ' Case-insensitive match of a name against a pattern in which '*' stands for any run of
         ' characters; without '*', the whole name must equal the pattern. An error returns False.
-        Dim PatternStartingPoint1 As Integer
+        Dim WildcardPos As Integer
 
-        Const NoStr As String = "*"
+        Const Wildcard As String = "*"
 
         On Error GoTo error_handler
 
@@ -1671,9 +1671,9 @@ error_handler:
                 If Len(CheckString) >= Len(Pattern) - 1 Then
                     ' Only the first '*' acts as a wildcard; any later '*' is compared as an
                     ' ordinary character.
-                    PatternStartingPoint1 = InStr(1, Pattern, NoStr, CompareMethod.Text)
+                    WildcardPos = InStr(1, Pattern, Wildcard, CompareMethod.Text)
 
-                    Select Case PatternStartingPoint1
+                    Select Case WildcardPos
                         'Pattern without a "*"
                         Case 0
                             Select Case UCase(CheckString)
@@ -1699,10 +1699,10 @@ error_handler:
                         Case 2 To Len(Pattern) - 1
                             ' Prefix and suffix are compared separately: for "851-*-A", the first
                             ' four and the last two characters of the name must match.
-                            Select Case UCase(Left(CheckString, PatternStartingPoint1 - 1))
-                                Case = UCase(Left(Pattern, PatternStartingPoint1 - 1))
-                                    Select Case UCase(Right(CheckString, Len(Pattern) - PatternStartingPoint1))
-                                        Case = UCase(Right(Pattern, Len(Pattern) - PatternStartingPoint1))
+                            Select Case UCase(Left(CheckString, WildcardPos - 1))
+                                Case = UCase(Left(Pattern, WildcardPos - 1))
+                                    Select Case UCase(Right(CheckString, Len(Pattern) - WildcardPos))
+                                        Case = UCase(Right(Pattern, Len(Pattern) - WildcardPos))
                                             IsPatternConform = True
                                     End Select
                             End Select
@@ -2336,7 +2336,7 @@ error_handler:
         Dim PaperSize As System.Drawing.Printing.PaperSize
         Dim PaperSizeNumber As Integer
         Dim _PrinterSettings As System.Drawing.Printing.PrinterSettings
-        Dim _Printer As System.Drawing.Printing.PageSettings
+        Dim _PageSettings As System.Drawing.Printing.PageSettings
         Dim msg As String
 
         'Amount of paper sizes found.
@@ -2353,14 +2353,14 @@ error_handler:
             PrinterDeviceNameFound = _PrinterSettings.PrinterName
             Select Case UCase(PrinterDeviceNameFound)
                 Case = UCase(PrinterDeviceName)
-                    _Printer = _PrinterSettings.DefaultPageSettings
+                    _PageSettings = _PrinterSettings.DefaultPageSettings
                     msg = "FoundDeviceName=""" & PrinterDeviceNameFound & """" & vbTab & _
                           "DefaultPageSettings:" & vbTab & _
-                          "Landscape=" & _Printer.Landscape & vbTab & _
-                          "PaperSource=" & _Printer.PaperSource.SourceName & vbTab & _
-                          "PaperSize=" & _Printer.PaperSize.PaperName & vbTab & _
-                          "PaperWidth=" & _Printer.PaperSize.Width & vbTab & _
-                          "PaperHeight=" & _Printer.PaperSize.Height
+                          "Landscape=" & _PageSettings.Landscape & vbTab & _
+                          "PaperSource=" & _PageSettings.PaperSource.SourceName & vbTab & _
+                          "PaperSize=" & _PageSettings.PaperSize.PaperName & vbTab & _
+                          "PaperWidth=" & _PageSettings.PaperSize.Width & vbTab & _
+                          "PaperHeight=" & _PageSettings.PaperSize.Height
 
                     MyLogger.Info(msg)
 
@@ -2415,19 +2415,19 @@ error_handler:
         ' Returns and logs the paper sources of the named printer, or Nothing if no printer has
         ' that name.
         Dim PaperSource As System.Drawing.Printing.PaperSource
-        Dim PaperSizeNumber As Integer
+        Dim PaperSourceNumber As Integer
         Dim _PrinterSettings As System.Drawing.Printing.PrinterSettings
         Dim msg As String
 
         'Amount of paper sources found.
-        Dim PaperSizesCount As Integer
+        Dim PaperSourcesCount As Integer
         Dim PrinterDeviceNameFound As String = ""
 
         On Error GoTo error_handler
         MyLogger.Start("PrinterDeviceName=" & PrinterDeviceName)
 
         For Each _PrinterSettings In SwGlobals.Printers
-            PaperSizesCount = 0
+            PaperSourcesCount = 0
             PrinterDeviceNameFound = _PrinterSettings.PrinterName
             Select Case UCase(PrinterDeviceNameFound)
                 Case = UCase(PrinterDeviceName)
@@ -2435,12 +2435,12 @@ error_handler:
                     MyLogger.Info(msg)
 
                     GetSupportedPaperSources = _PrinterSettings.PaperSources
-                    PaperSizesCount = GetSupportedPaperSources.Count
+                    PaperSourcesCount = GetSupportedPaperSources.Count
 
-                    msg = "Supported paper sources (" & PaperSizesCount & "):"
+                    msg = "Supported paper sources (" & PaperSourcesCount & "):"
                     MyLogger.Info(msg)
-                    For PaperSizeNumber = 0 To PaperSizesCount - 1
-                        PaperSource = GetSupportedPaperSources.Item(PaperSizeNumber)
+                    For PaperSourceNumber = 0 To PaperSourcesCount - 1
+                        PaperSource = GetSupportedPaperSources.Item(PaperSourceNumber)
                         msg = Space(6 - Len(PaperSource.Kind.ToString())) & PaperSource.Kind.ToString() & Space(2) & PaperSource.SourceName
                         MyLogger.Info(msg)
                     Next
@@ -2452,7 +2452,7 @@ error_handler:
 
 get_out:
         On Error Resume Next 'Not Goto....
-        MyLogger.End("PaperSourcesCount=" & PaperSizesCount & vbTab & _
+        MyLogger.End("PaperSourcesCount=" & PaperSourcesCount & vbTab & _
                      "PrinterDeviceName=" & PrinterDeviceNameFound _
                     )
         Exit Function
@@ -2471,21 +2471,21 @@ error_handler:
 
         ' True when the named printer lists a paper source whose RawKind equals the DMBIN code;
         ' False for an unknown printer or on error.
-        Dim PaperSize As System.Drawing.Printing.PaperSource
-        Dim PaperSizeNumber As Integer
-        Dim PaperSizeCollection As System.Drawing.Printing.PrinterSettings.PaperSourceCollection
+        Dim PaperSource As System.Drawing.Printing.PaperSource
+        Dim PaperSourceNumber As Integer
+        Dim PaperSources As System.Drawing.Printing.PrinterSettings.PaperSourceCollection
 
         On Error GoTo error_handler
         MyLogger.Start("PrinterDeviceName=" & PrinterDeviceName & vbTab & _
             "CheckPaperSourceNumber=" & CInt(CheckPaperSourceNumber) _
         )
 
-        PaperSizeCollection = GetSupportedPaperSources(PrinterDeviceName)
+        PaperSources = GetSupportedPaperSources(PrinterDeviceName)
 
-        If Not IsNothing(PaperSizeCollection) Then
-            For PaperSizeNumber = 0 To PaperSizeCollection.Count - 1
-                PaperSize = PaperSizeCollection.Item(PaperSizeNumber)
-                Select Case PaperSize.RawKind
+        If Not IsNothing(PaperSources) Then
+            For PaperSourceNumber = 0 To PaperSources.Count - 1
+                PaperSource = PaperSources.Item(PaperSourceNumber)
+                Select Case PaperSource.RawKind
                     Case = CInt(CheckPaperSourceNumber)
                         CheckPaperSourceSupported = True
                         Exit For
@@ -2702,7 +2702,7 @@ get_out:
         ' ReadDrawingPrintDefsFromStandardIni returns; slots 1 to 13 stay Nothing.
         Dim MyIni As New IniReader(IniFileName)
         Dim ResultPageSizeSection As Object = Nothing
-        Dim ActSectionName As Object = Nothing
+        Dim ActSectionValues As Object = Nothing
         Dim AppPrintOption As AppPrintOptions
 
         On Error GoTo error_handler
@@ -2711,53 +2711,53 @@ get_out:
 
         If Not IsNothing(MyIni) Then
             ReDim ResultPageSizeSection(0 To AppPrintSetup.DwgPapersUserDefined)
-            ReDim ActSectionName(0 To AppPrintOptions.SheetNameExcludeString)
+            ReDim ActSectionValues(0 To AppPrintOptions.SheetNameExcludeString)
 
             ' [Nothing] is the default for a missing key and is turned into Nothing below, so a
             ' key present with an empty value stays "" and can still clear a setting. A key whose
             ' value is literally [Nothing] counts as missing.
-            ActSectionName(AppPrintOptions.PrinterName) = MyIni.ReadString(SectionName, "Printer", "[Nothing]")
-            ActSectionName(AppPrintOptions.PrintToFileName) = MyIni.ReadString(SectionName, "PrintToFile", "[Nothing]")
+            ActSectionValues(AppPrintOptions.PrinterName) = MyIni.ReadString(SectionName, "Printer", "[Nothing]")
+            ActSectionValues(AppPrintOptions.PrintToFileName) = MyIni.ReadString(SectionName, "PrintToFile", "[Nothing]")
             ' The PagesArray key fills PageNumbersArray, while Pages fills PageNumbersString. For
             ' drawings, PrintDocByIniDefs later replaces PageNumbersArray with the computed sheet
             ' ranges.
-            ActSectionName(AppPrintOptions.PageNumbersArray) = MyIni.ReadString(SectionName, "PagesArray", "[Nothing]")
-            ActSectionName(AppPrintOptions.numCopies) = MyIni.ReadString(SectionName, "Copies", "[Nothing]")
-            ActSectionName(AppPrintOptions.collate) = MyIni.ReadString(SectionName, "Collate", "[Nothing]")
-            ActSectionName(AppPrintOptions.PageSetupToUse) = MyIni.ReadString(SectionName, "PageSetupToUse", "[Nothing]")
-            ActSectionName(AppPrintOptions.PrintOrientation) = MyIni.ReadString(SectionName, "Orientation", "[Nothing]")
-            ActSectionName(AppPrintOptions.PrintScaleToFit) = MyIni.ReadString(SectionName, "ScaleToFit", "[Nothing]")
-            ActSectionName(AppPrintOptions.PrintScale) = MyIni.ReadString(SectionName, "Scale", "[Nothing]")
-            ActSectionName(AppPrintOptions.PaperSource) = MyIni.ReadString(SectionName, "PaperSource", "[Nothing]")
-            ActSectionName(AppPrintOptions.PaperSize) = MyIni.ReadString(SectionName, "PaperSize", "[Nothing]")
-            ActSectionName(AppPrintOptions.PaperLength) = MyIni.ReadString(SectionName, "PaperLength", "[Nothing]")
-            ActSectionName(AppPrintOptions.PaperWidth) = MyIni.ReadString(SectionName, "PaperWidth", "[Nothing]")
-            ActSectionName(AppPrintOptions.LeftHeader) = MyIni.ReadString(SectionName, "LeftHeader", "[Nothing]")
-            ActSectionName(AppPrintOptions.CenterHeader) = MyIni.ReadString(SectionName, "CenterHeader", "[Nothing]")
-            ActSectionName(AppPrintOptions.RightHeader) = MyIni.ReadString(SectionName, "RightHeader", "[Nothing]")
-            ActSectionName(AppPrintOptions.LeftFooter) = MyIni.ReadString(SectionName, "LeftFooter", "[Nothing]")
-            ActSectionName(AppPrintOptions.CenterFooter) = MyIni.ReadString(SectionName, "CenterFooter", "[Nothing]")
-            ActSectionName(AppPrintOptions.RightFooter) = MyIni.ReadString(SectionName, "RightFooter", "[Nothing]")
-            ActSectionName(AppPrintOptions.SetFullHeader) = MyIni.ReadString(SectionName, "SetFullHeader", "[Nothing]")
-            ActSectionName(AppPrintOptions.SetFullFooter) = MyIni.ReadString(SectionName, "SetFullFooter", "[Nothing]")
-            ActSectionName(AppPrintOptions.SetPageSetupResolution) = MyIni.ReadString(SectionName, "SetPageSetupResolution", "[Nothing]")
-            ActSectionName(AppPrintOptions.SetDrwViewDisplayMode) = MyIni.ReadString(SectionName, "SetDrwViewDisplayMode", "[Nothing]")
-            ActSectionName(AppPrintOptions.MacroFile) = MyIni.ReadString(SectionName, "MacroFile", "[Nothing]")
-            ActSectionName(AppPrintOptions.MacroModule) = MyIni.ReadString(SectionName, "MacroModule", "[Nothing]")
-            ActSectionName(AppPrintOptions.MacroProcedure) = MyIni.ReadString(SectionName, "MacroProcedure", "[Nothing]")
-            ActSectionName(AppPrintOptions.PageNumbersString) = MyIni.ReadString(SectionName, "Pages", "[Nothing]")
-            ActSectionName(AppPrintOptions.SheetNameIncludeString) = MyIni.ReadString(SectionName, "SheetNameIncludeString", "[Nothing]")
-            ActSectionName(AppPrintOptions.SheetNameExcludeString) = MyIni.ReadString(SectionName, "SheetNameExcludeString", "[Nothing]")
+            ActSectionValues(AppPrintOptions.PageNumbersArray) = MyIni.ReadString(SectionName, "PagesArray", "[Nothing]")
+            ActSectionValues(AppPrintOptions.numCopies) = MyIni.ReadString(SectionName, "Copies", "[Nothing]")
+            ActSectionValues(AppPrintOptions.collate) = MyIni.ReadString(SectionName, "Collate", "[Nothing]")
+            ActSectionValues(AppPrintOptions.PageSetupToUse) = MyIni.ReadString(SectionName, "PageSetupToUse", "[Nothing]")
+            ActSectionValues(AppPrintOptions.PrintOrientation) = MyIni.ReadString(SectionName, "Orientation", "[Nothing]")
+            ActSectionValues(AppPrintOptions.PrintScaleToFit) = MyIni.ReadString(SectionName, "ScaleToFit", "[Nothing]")
+            ActSectionValues(AppPrintOptions.PrintScale) = MyIni.ReadString(SectionName, "Scale", "[Nothing]")
+            ActSectionValues(AppPrintOptions.PaperSource) = MyIni.ReadString(SectionName, "PaperSource", "[Nothing]")
+            ActSectionValues(AppPrintOptions.PaperSize) = MyIni.ReadString(SectionName, "PaperSize", "[Nothing]")
+            ActSectionValues(AppPrintOptions.PaperLength) = MyIni.ReadString(SectionName, "PaperLength", "[Nothing]")
+            ActSectionValues(AppPrintOptions.PaperWidth) = MyIni.ReadString(SectionName, "PaperWidth", "[Nothing]")
+            ActSectionValues(AppPrintOptions.LeftHeader) = MyIni.ReadString(SectionName, "LeftHeader", "[Nothing]")
+            ActSectionValues(AppPrintOptions.CenterHeader) = MyIni.ReadString(SectionName, "CenterHeader", "[Nothing]")
+            ActSectionValues(AppPrintOptions.RightHeader) = MyIni.ReadString(SectionName, "RightHeader", "[Nothing]")
+            ActSectionValues(AppPrintOptions.LeftFooter) = MyIni.ReadString(SectionName, "LeftFooter", "[Nothing]")
+            ActSectionValues(AppPrintOptions.CenterFooter) = MyIni.ReadString(SectionName, "CenterFooter", "[Nothing]")
+            ActSectionValues(AppPrintOptions.RightFooter) = MyIni.ReadString(SectionName, "RightFooter", "[Nothing]")
+            ActSectionValues(AppPrintOptions.SetFullHeader) = MyIni.ReadString(SectionName, "SetFullHeader", "[Nothing]")
+            ActSectionValues(AppPrintOptions.SetFullFooter) = MyIni.ReadString(SectionName, "SetFullFooter", "[Nothing]")
+            ActSectionValues(AppPrintOptions.SetPageSetupResolution) = MyIni.ReadString(SectionName, "SetPageSetupResolution", "[Nothing]")
+            ActSectionValues(AppPrintOptions.SetDrwViewDisplayMode) = MyIni.ReadString(SectionName, "SetDrwViewDisplayMode", "[Nothing]")
+            ActSectionValues(AppPrintOptions.MacroFile) = MyIni.ReadString(SectionName, "MacroFile", "[Nothing]")
+            ActSectionValues(AppPrintOptions.MacroModule) = MyIni.ReadString(SectionName, "MacroModule", "[Nothing]")
+            ActSectionValues(AppPrintOptions.MacroProcedure) = MyIni.ReadString(SectionName, "MacroProcedure", "[Nothing]")
+            ActSectionValues(AppPrintOptions.PageNumbersString) = MyIni.ReadString(SectionName, "Pages", "[Nothing]")
+            ActSectionValues(AppPrintOptions.SheetNameIncludeString) = MyIni.ReadString(SectionName, "SheetNameIncludeString", "[Nothing]")
+            ActSectionValues(AppPrintOptions.SheetNameExcludeString) = MyIni.ReadString(SectionName, "SheetNameExcludeString", "[Nothing]")
 
             For AppPrintOption = AppPrintOptions.PrinterName To AppPrintOptions.SheetNameExcludeString
                 ' Only the sentinel is mapped to Nothing; every other value, including an empty
                 ' one, is kept as read.
-                If ActSectionName(AppPrintOption) = "[Nothing]" Then
-                    ActSectionName(AppPrintOption) = Nothing
+                If ActSectionValues(AppPrintOption) = "[Nothing]" Then
+                    ActSectionValues(AppPrintOption) = Nothing
                 End If
             Next
 
-            ResultPageSizeSection(AppPrintSetup.DwgGlobal) = ActSectionName
+            ResultPageSizeSection(AppPrintSetup.DwgGlobal) = ActSectionValues
 
         End If
 
@@ -2782,7 +2782,7 @@ get_out:
         Dim MyIni As New IniReader(IniFileName)
 
         Dim ResultDrawingSheetFormatSize As Object = Nothing
-        Dim ActSectionName As Object = Nothing
+        Dim ActSectionValues As Object = Nothing
         Dim ActSectionFound As System.Collections.ArrayList = Nothing
         Dim ActSectionNumber As Integer
         Dim SheetItem As AppPrintSetup
@@ -2814,53 +2814,53 @@ get_out:
 
                                     ' A new array for each section keeps the slots from sharing
                                     ' one option array.
-                                    ReDim ActSectionName(0 To AppPrintOptions.SheetNameExcludeString)
+                                    ReDim ActSectionValues(0 To AppPrintOptions.SheetNameExcludeString)
 
-                                    ActSectionName(AppPrintOptions.PrinterName) = MyIni.ReadString(ActSectionText, "Printer", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.PrinterName) = MyIni.ReadString(ActSectionText, "Printer", "[Nothing]")
 
-                                    ActSectionName(AppPrintOptions.PrintToFileName) = MyIni.ReadString(ActSectionText, "PrintToFile", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.PageNumbersArray) = MyIni.ReadString(ActSectionText, "PagesArray", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.numCopies) = MyIni.ReadString(ActSectionText, "Copies", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.collate) = MyIni.ReadString(ActSectionText, "Collate", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.PageSetupToUse) = MyIni.ReadString(ActSectionText, "PageSetupToUse", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.PrintToFileName) = MyIni.ReadString(ActSectionText, "PrintToFile", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.PageNumbersArray) = MyIni.ReadString(ActSectionText, "PagesArray", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.numCopies) = MyIni.ReadString(ActSectionText, "Copies", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.collate) = MyIni.ReadString(ActSectionText, "Collate", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.PageSetupToUse) = MyIni.ReadString(ActSectionText, "PageSetupToUse", "[Nothing]")
 
-                                    ActSectionName(AppPrintOptions.PrintOrientation) = MyIni.ReadString(ActSectionText, "Orientation", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.PrintScaleToFit) = MyIni.ReadString(ActSectionText, "ScaleToFit", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.PrintScale) = MyIni.ReadString(ActSectionText, "Scale", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.PrintOrientation) = MyIni.ReadString(ActSectionText, "Orientation", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.PrintScaleToFit) = MyIni.ReadString(ActSectionText, "ScaleToFit", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.PrintScale) = MyIni.ReadString(ActSectionText, "Scale", "[Nothing]")
 
-                                    ActSectionName(AppPrintOptions.PaperSource) = MyIni.ReadString(ActSectionText, "PaperSource", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.PaperSize) = MyIni.ReadString(ActSectionText, "PaperSize", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.PaperLength) = MyIni.ReadString(ActSectionText, "PaperLength", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.PaperWidth) = MyIni.ReadString(ActSectionText, "PaperWidth", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.PaperSource) = MyIni.ReadString(ActSectionText, "PaperSource", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.PaperSize) = MyIni.ReadString(ActSectionText, "PaperSize", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.PaperLength) = MyIni.ReadString(ActSectionText, "PaperLength", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.PaperWidth) = MyIni.ReadString(ActSectionText, "PaperWidth", "[Nothing]")
 
-                                    ActSectionName(AppPrintOptions.LeftHeader) = MyIni.ReadString(ActSectionText, "LeftHeader", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.CenterHeader) = MyIni.ReadString(ActSectionText, "CenterHeader", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.RightHeader) = MyIni.ReadString(ActSectionText, "RightHeader", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.LeftFooter) = MyIni.ReadString(ActSectionText, "LeftFooter", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.CenterFooter) = MyIni.ReadString(ActSectionText, "CenterFooter", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.RightFooter) = MyIni.ReadString(ActSectionText, "RightFooter", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.LeftHeader) = MyIni.ReadString(ActSectionText, "LeftHeader", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.CenterHeader) = MyIni.ReadString(ActSectionText, "CenterHeader", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.RightHeader) = MyIni.ReadString(ActSectionText, "RightHeader", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.LeftFooter) = MyIni.ReadString(ActSectionText, "LeftFooter", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.CenterFooter) = MyIni.ReadString(ActSectionText, "CenterFooter", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.RightFooter) = MyIni.ReadString(ActSectionText, "RightFooter", "[Nothing]")
 
-                                    ActSectionName(AppPrintOptions.SetFullHeader) = MyIni.ReadString(ActSectionText, "SetFullHeader", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.SetFullFooter) = MyIni.ReadString(ActSectionText, "SetFullFooter", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.SetPageSetupResolution) = MyIni.ReadString(ActSectionText, "SetPageSetupResolution", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.SetDrwViewDisplayMode) = MyIni.ReadString(ActSectionText, "SetDrwViewDisplayMode", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.SetFullHeader) = MyIni.ReadString(ActSectionText, "SetFullHeader", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.SetFullFooter) = MyIni.ReadString(ActSectionText, "SetFullFooter", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.SetPageSetupResolution) = MyIni.ReadString(ActSectionText, "SetPageSetupResolution", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.SetDrwViewDisplayMode) = MyIni.ReadString(ActSectionText, "SetDrwViewDisplayMode", "[Nothing]")
 
-                                    ActSectionName(AppPrintOptions.MacroFile) = MyIni.ReadString(ActSectionText, "MacroFile", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.MacroModule) = MyIni.ReadString(ActSectionText, "MacroModule", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.MacroProcedure) = MyIni.ReadString(ActSectionText, "MacroProcedure", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.MacroFile) = MyIni.ReadString(ActSectionText, "MacroFile", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.MacroModule) = MyIni.ReadString(ActSectionText, "MacroModule", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.MacroProcedure) = MyIni.ReadString(ActSectionText, "MacroProcedure", "[Nothing]")
 
-                                    ActSectionName(AppPrintOptions.PageNumbersString) = MyIni.ReadString(ActSectionText, "Pages", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.SheetNameIncludeString) = MyIni.ReadString(ActSectionText, "SheetNameIncludeString", "[Nothing]")
-                                    ActSectionName(AppPrintOptions.SheetNameExcludeString) = MyIni.ReadString(ActSectionText, "SheetNameExcludeString", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.PageNumbersString) = MyIni.ReadString(ActSectionText, "Pages", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.SheetNameIncludeString) = MyIni.ReadString(ActSectionText, "SheetNameIncludeString", "[Nothing]")
+                                    ActSectionValues(AppPrintOptions.SheetNameExcludeString) = MyIni.ReadString(ActSectionText, "SheetNameExcludeString", "[Nothing]")
 
                                     For AppPrintOption = AppPrintOptions.PrinterName To AppPrintOptions.SheetNameExcludeString
-                                        If ActSectionName(AppPrintOption) = "[Nothing]" Then
-                                            ActSectionName(AppPrintOption) = Nothing
+                                        If ActSectionValues(AppPrintOption) = "[Nothing]" Then
+                                            ActSectionValues(AppPrintOption) = Nothing
                                         End If
                                     Next
 
                                     'Set the parameters for the PageSetup-Defaults ActSheetFormat
-                                    ResultDrawingSheetFormatSize(SheetItem) = ActSectionName
+                                    ResultDrawingSheetFormatSize(SheetItem) = ActSectionValues
                                     Exit For
 
                             End Select

@@ -37,7 +37,7 @@ Module SwTraversals
     '-----------------------------------------
     Public Sub TraversePart(ByRef Part As SwPartDocWrapper, ByRef PDMDocument As IDocument, ByVal Level As Integer, Optional ByVal CheckPDMKnown As Boolean = False, Optional ByVal CollectPDMDocs As Boolean = False, Optional ByRef IsAnyDocPDMUnKnown As Boolean = False, Optional ByRef WriteProperties As Boolean = False, Optional ByVal WriteBackPropertiesFromPDM As Boolean = False, Optional ByVal CheckSaveFlag As Boolean = False, Optional ByVal CheckReadOnlyState As Boolean = False, Optional ByVal SetReadOnlyState As Boolean = False, Optional ByVal SetReadOnlyAttributes As Boolean = False, Optional ByVal SetReadOnly As Boolean = False, Optional ByVal SetReadOnlyIfNotCheckedOutByMe As Boolean = False, Optional ByRef AnyStateChanged As Boolean = False, Optional ByRef AnyStateChangeFailed As Boolean = False, Optional ByRef AnyDocDirty As Boolean = False)
         '-------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------
-        Dim Open_SilentMode As Boolean 'Änderung: 22.09.2004 - wg. PDM Standard - Hinzufügen einfügen
+        Dim DocWasOpen As Boolean 'Änderung: 22.09.2004 - wg. PDM Standard - Hinzufügen einfügen
 
         ' Handles one part, then the parts its stock features refer to. Level is only logged and
         ' passed on. When PDMDocument is Nothing, it is looked up from the part's path and handed
@@ -47,13 +47,13 @@ Module SwTraversals
         Dim Path As String
         Dim Dependencies As Object
         Dim Dependenciy As Integer
-        Dim IsKnownPDM As Boolean
+        Dim IsUnknownPDM As Boolean
         Dim IsCheckedOutByMe As Boolean
         Dim PDMChildDocument As IDocument = Nothing
         Dim IsOpenedReadOnly As Boolean
         Dim IsOpenedViewOnly As Boolean
         Dim ReadOnlyStateChanged As Boolean
-        Dim StateChanged As Boolean = True
+        Dim ContinueTraversal As Boolean = True
         Dim IsSaveNeeded As Boolean
         Dim Doc_As_SwModelDocWrapper As SwModelDocWrapper
         Dim FilePath As String
@@ -98,23 +98,21 @@ Module SwTraversals
                 PDM.ClearAllChildren(PDMDocument)
                 '---------------------------------------------------------------------------------------------------------------------------------------------------------------
 
-                ' IsKnownPDM holds the negation of PDM.IsKnown: True means the document is not
-                ' known to PDM.
-                IsKnownPDM = Not PDM.IsKnown(PDMDocument)
+                IsUnknownPDM = Not PDM.IsKnown(PDMDocument)
 
-                IsAnyDocPDMUnKnown = IsAnyDocPDMUnKnown Or IsKnownPDM
+                IsAnyDocPDMUnKnown = IsAnyDocPDMUnKnown Or IsUnknownPDM
 
                 If CollectPDMDocs Then
                     ' Checkout is only queried for documents known to PDM. For the others,
                     ' IsCheckedOutByMe stays False.
-                    If Not IsKnownPDM Then
+                    If Not IsUnknownPDM Then
                         IsCheckedOutByMe = PDM.IsCheckedOutByMe(PDMDocument)
                     End If
 
                     If WriteProperties Then
                         ' Properties are exported for documents unknown to PDM or checked out by
                         ' the current user.
-                        If IsKnownPDM Or IsCheckedOutByMe Then
+                        If IsUnknownPDM Or IsCheckedOutByMe Then
                             swDocInfos.SW_ExportDocInfosToPDM(PDMDocument, Doc_As_SwModelDocWrapper)
                         End If
                     End If
@@ -122,7 +120,7 @@ Module SwTraversals
                     If WriteBackPropertiesFromPDM Then
                         ' Properties are imported only into documents known to PDM and checked out
                         ' by the current user.
-                        If Not IsKnownPDM And IsCheckedOutByMe Then
+                        If Not IsUnknownPDM And IsCheckedOutByMe Then
                             swDocInfos.SW_ImportDocInfosFromPDM(PDMDocument, Doc_As_SwModelDocWrapper, "")
                         End If
                     End If
@@ -160,7 +158,7 @@ Module SwTraversals
                         ReadOnlyStateChanged = Doc_As_SwModelDocWrapper.SetReadOnlyState(SetReadOnly)
                         If Not ReadOnlyStateChanged Then
                             AnyStateChangeFailed = True
-                            StateChanged = False
+                            ContinueTraversal = False
                         End If
                     Else
                         ' When only checking, or when settings are suspended, a mismatch is
@@ -183,7 +181,7 @@ Module SwTraversals
                 AnyStateChanged = AnyStateChanged Or ReadOnlyStateChanged
                 ' In check mode one mismatch answers the question, so the walk stops descending.
                 If AnyStateChanged And CheckReadOnlyState Then
-                    StateChanged = False
+                    ContinueTraversal = False
                 End If
 
             ElseIf CheckSaveFlag Then
@@ -193,13 +191,13 @@ Module SwTraversals
                 ' One unsaved document is enough. The walk stops descending while AnyDocDirty is
                 ' True, including when it was already True from an earlier document.
                 If AnyDocDirty Then
-                    StateChanged = False
+                    ContinueTraversal = False
                 End If
             End If
 
-            ' StateChanged is False when a read-only switch failed, a check found a change, or a
-            ' dirty document was found. The children are then skipped.
-            If StateChanged Then
+            ' ContinueTraversal is False when a read-only switch failed, a check found a change, or
+            ' a dirty document was found. The children are then skipped.
+            If ContinueTraversal Then
                 Dependencies = SW_GetPartDependencies(Part)
 
                 If IsArray(Dependencies) Then
@@ -213,16 +211,16 @@ Module SwTraversals
                                 ' does not clear the child's own links.
                                 PDMChildDocument = PDM.GetDocument(Path)
 
-                                IsKnownPDM = Not PDM.IsKnown(PDMChildDocument)
+                                IsUnknownPDM = Not PDM.IsKnown(PDMChildDocument)
 
-                                IsAnyDocPDMUnKnown = IsAnyDocPDMUnKnown Or IsKnownPDM
+                                IsAnyDocPDMUnKnown = IsAnyDocPDMUnKnown Or IsUnknownPDM
 
                                 If CollectPDMDocs Then
                                     PDM.AddChildDocToParent(PDMDocument, PDMChildDocument)
                                 End If
                             End If
 
-                            Doc = SwDocMainFuncs.SW_OpenDoc(Path, Open_SilentMode)
+                            Doc = SwDocMainFuncs.SW_OpenDoc(Path, DocWasOpen)
 
                             If Not IsNothing(Doc) Then
                                 Doctype = Doc.Get_Type()
@@ -237,9 +235,8 @@ Module SwTraversals
                                     Case Else
                                 End Select
 
-                                ' Closes the child again unless Open_SilentMode is True after
-                                ' SW_OpenDoc.
-                                If Not Open_SilentMode Then
+                                ' Closes the child again unless it was already open before SW_OpenDoc.
+                                If Not DocWasOpen Then
                                     SW_QuitDoc(Path, Nothing)
 
                                 End If
@@ -285,7 +282,7 @@ ErrorHandler:
            Optional ByVal CheckSaveFlag As Boolean = False, Optional ByVal CheckReadOnlyState As Boolean = False, Optional ByVal SetReadOnlyState As Boolean = False, Optional ByVal SetReadOnlyAttributes As Boolean = False, Optional ByVal SetReadOnly As Boolean = False, Optional ByVal SetReadOnlyIfNotCheckedOutByMe As Boolean = False, _
            Optional ByRef AnyStateChanged As Boolean = False, Optional ByRef AnyStateChangeFailed As Boolean = False, Optional ByRef AnyDocDirty As Boolean = False)
         '-------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------
-        Dim Open_SilentMode As Boolean 'Änderung: 22.09.2004 - wg. PDM Standard - Hinzufügen einfügen
+        Dim DocWasOpen As Boolean 'Änderung: 22.09.2004 - wg. PDM Standard - Hinzufügen einfügen
 
         ' Handles one drawing, then every model its views show. Parts go to TraversePart and
         ' assemblies to TraverseAssembly, both at Level + 1.
@@ -294,13 +291,13 @@ ErrorHandler:
         Dim Path As String
         Dim Dependencies As Object
         Dim Dependenciy As Integer
-        Dim IsKnownPDM As Boolean
+        Dim IsUnknownPDM As Boolean
         Dim IsCheckedOutByMe As Boolean
         Dim PDMChildDocument As IDocument = Nothing
         Dim IsOpenedReadOnly As Boolean
         Dim IsOpenedViewOnly As Boolean
         Dim ReadOnlyStateChanged As Boolean
-        Dim StateChanged As Boolean = True
+        Dim ContinueTraversal As Boolean = True
         Dim IsSaveNeeded As Boolean
         Dim Doc_As_SwModelDocWrapper As SwModelDocWrapper
         Dim FilePath As String
@@ -342,23 +339,23 @@ ErrorHandler:
                 PDM.ClearAllChildren(PDMDocument)
                 '-------------------------------
 
-                IsKnownPDM = Not PDM.IsKnown(PDMDocument)
+                IsUnknownPDM = Not PDM.IsKnown(PDMDocument)
 
-                IsAnyDocPDMUnKnown = IsAnyDocPDMUnKnown Or IsKnownPDM
+                IsAnyDocPDMUnKnown = IsAnyDocPDMUnKnown Or IsUnknownPDM
 
                 If CollectPDMDocs Then
-                    If Not IsKnownPDM Then
+                    If Not IsUnknownPDM Then
                         IsCheckedOutByMe = PDM.IsCheckedOutByMe(PDMDocument)
                     End If
 
                     If WriteProperties Then
-                        If IsKnownPDM Or IsCheckedOutByMe Then
+                        If IsUnknownPDM Or IsCheckedOutByMe Then
                             swDocInfos.SW_ExportDocInfosToPDM(PDMDocument, Doc_As_SwModelDocWrapper)
                         End If
                     End If
 
                     If WriteBackPropertiesFromPDM Then
-                        If Not IsKnownPDM And IsCheckedOutByMe Then
+                        If Not IsUnknownPDM And IsCheckedOutByMe Then
                             swDocInfos.SW_ImportDocInfosFromPDM(PDMDocument, Doc_As_SwModelDocWrapper, "")
                         End If
                     End If
@@ -395,7 +392,7 @@ ErrorHandler:
                         ReadOnlyStateChanged = Doc_As_SwModelDocWrapper.SetReadOnlyState(SetReadOnly)
                         If Not ReadOnlyStateChanged Then
                             AnyStateChangeFailed = True
-                            StateChanged = False
+                            ContinueTraversal = False
                         End If
                     Else
                         ReadOnlyStateChanged = True
@@ -410,7 +407,7 @@ ErrorHandler:
 
                 AnyStateChanged = AnyStateChanged Or ReadOnlyStateChanged
                 If AnyStateChanged And CheckReadOnlyState Then
-                    StateChanged = False
+                    ContinueTraversal = False
                 End If
 
             ElseIf CheckSaveFlag Then
@@ -418,11 +415,11 @@ ErrorHandler:
 
                 AnyDocDirty = AnyDocDirty Or IsSaveNeeded
                 If AnyDocDirty Then
-                    StateChanged = False
+                    ContinueTraversal = False
                 End If
             End If
 
-            If StateChanged Then
+            If ContinueTraversal Then
                 Dependencies = SW_GetDrawingChildDocuments(Drawing)
 
                 If IsArray(Dependencies) Then
@@ -435,16 +432,16 @@ ErrorHandler:
                             If CheckPDMKnown Or CollectPDMDocs Then
                                 PDMChildDocument = PDM.GetDocument(Path)
 
-                                IsKnownPDM = Not PDM.IsKnown(PDMChildDocument)
+                                IsUnknownPDM = Not PDM.IsKnown(PDMChildDocument)
 
-                                IsAnyDocPDMUnKnown = IsAnyDocPDMUnKnown Or IsKnownPDM
+                                IsAnyDocPDMUnKnown = IsAnyDocPDMUnKnown Or IsUnknownPDM
 
                                 If CollectPDMDocs Then
                                     PDM.AddChildDocToParent(PDMDocument, PDMChildDocument)
                                 End If
                             End If
 
-                            Doc = SwDocMainFuncs.SW_OpenDoc(Path, Open_SilentMode)
+                            Doc = SwDocMainFuncs.SW_OpenDoc(Path, DocWasOpen)
 
                             If Not IsNothing(Doc) Then
                                 Doctype = Doc.Get_Type()
@@ -462,7 +459,7 @@ ErrorHandler:
                                     Case Else
                                 End Select
 
-                                If Not Open_SilentMode Then
+                                If Not DocWasOpen Then
                                     SW_QuitDoc(Path, Nothing)
 
                                 End If
@@ -510,11 +507,11 @@ ErrorHandler:
         ' TraverseComponent at the same Level.
         Dim RootComp As Component2
         Dim IsCheckedOutByMe As Boolean
-        Dim IsKnownPDM As Boolean
+        Dim IsUnknownPDM As Boolean
         Dim IsOpenedReadOnly As Boolean
         Dim IsOpenedViewOnly As Boolean
         Dim ReadOnlyStateChanged As Boolean
-        Dim StateChanged As Boolean = True
+        Dim ContinueTraversal As Boolean = True
         Dim IsSaveNeeded As Boolean
         Dim Doc_As_SwModeldoc As SwModelDocWrapper
         Dim FilePath As String
@@ -553,23 +550,23 @@ ErrorHandler:
                     PDMDocument = PDM.GetDocument(FilePath)
                 End If
 
-                IsKnownPDM = Not PDM.IsKnown(PDMDocument)
+                IsUnknownPDM = Not PDM.IsKnown(PDMDocument)
 
-                IsAnyDocPDMUnKnown = IsAnyDocPDMUnKnown Or IsKnownPDM
+                IsAnyDocPDMUnKnown = IsAnyDocPDMUnKnown Or IsUnknownPDM
 
                 If CollectPDMDocs Then
-                    If Not IsKnownPDM Then
+                    If Not IsUnknownPDM Then
                         IsCheckedOutByMe = PDM.IsCheckedOutByMe(PDMDocument)
                     End If
 
                     If WriteProperties Then
-                        If IsKnownPDM Or IsCheckedOutByMe Then
+                        If IsUnknownPDM Or IsCheckedOutByMe Then
                             swDocInfos.SW_ExportDocInfosToPDM(PDMDocument, Doc_As_SwModeldoc)
                         End If
                     End If
 
                     If WriteBackPropertiesFromPDM Then
-                        If Not IsKnownPDM And IsCheckedOutByMe Then
+                        If Not IsUnknownPDM And IsCheckedOutByMe Then
                             swDocInfos.SW_ImportDocInfosFromPDM(PDMDocument, Doc_As_SwModeldoc, "")
                         End If
                     End If
@@ -603,7 +600,7 @@ ErrorHandler:
                         ReadOnlyStateChanged = Doc_As_SwModeldoc.SetReadOnlyState(SetReadOnly)
                         If Not ReadOnlyStateChanged Then
                             AnyStateChangeFailed = True
-                            StateChanged = False
+                            ContinueTraversal = False
                         End If
                     Else
                         ReadOnlyStateChanged = True
@@ -618,7 +615,7 @@ ErrorHandler:
 
                 AnyStateChanged = AnyStateChanged Or ReadOnlyStateChanged
                 If AnyStateChanged And CheckReadOnlyState Then
-                    StateChanged = False
+                    ContinueTraversal = False
                 End If
 
             ElseIf CheckSaveFlag Then
@@ -626,11 +623,11 @@ ErrorHandler:
 
                 AnyDocDirty = AnyDocDirty Or IsSaveNeeded
                 If AnyDocDirty Then
-                    StateChanged = False
+                    ContinueTraversal = False
                 End If
             End If
 
-            If StateChanged Then
+            If ContinueTraversal Then
 
                 'Root Component holen
                 swConfig = Doc_As_SwModeldoc.GetActiveConfiguration()
@@ -675,17 +672,17 @@ ErrorHandler:
         '-------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------
         Dim Doctype As swDocumentTypes_e
         ' Walks the direct children of swComponent and recurses into subassemblies. PDMDocument is
-        ' the parent that the children are linked to. The first child that sets StateChanged to
-        ' False ends the loop for its remaining siblings.
-        Dim Config As String
+        ' the parent that the children are linked to. The first child that sets ContinueTraversal
+        ' to False ends the loop for its remaining siblings.
+        Dim ComponentPath As String
         Dim Index As Integer
-        Dim IsKnownPDM As Boolean
+        Dim IsUnknownPDM As Boolean
         Dim IsCheckedOutByMe As Boolean
         Dim PDMChildDocument As IDocument = Nothing
         Dim IsOpenedReadOnly As Boolean
         Dim IsOpenedViewOnly As Boolean
         Dim ReadOnlyStateChanged As Boolean
-        Dim StateChanged As Boolean = True
+        Dim ContinueTraversal As Boolean = True
         Dim IsSaveNeeded As Boolean
         Dim Doc As SwModelDocWrapper
         Dim ChildComponents As Object
@@ -721,9 +718,8 @@ ErrorHandler:
                 For Index = 0 To UBound(ChildComponents)
                     ChildComponent = ChildComponents(Index)
 
-                    ' Config holds the component's file path. It is the PDM key and the file whose
-                    ' attribute is set.
-                    Config = ChildComponent.GetPathName()
+                    ' The component's file path is the PDM key and the file whose attribute is set.
+                    ComponentPath = ChildComponent.GetPathName()
 
                     ' Doc is Nothing when the component's model is not loaded. Such components are
                     ' still linked in PDM, but get no property exchange, no BOM entry and no
@@ -731,18 +727,18 @@ ErrorHandler:
                     Doc = SW_GetComponentsModelDoc(ChildComponent)
 
                     If CheckPDMKnown Or CollectPDMDocs Then
-                        PDMChildDocument = PDM.GetDocument(Config)
+                        PDMChildDocument = PDM.GetDocument(ComponentPath)
 
-                        IsKnownPDM = Not PDM.IsKnown(PDMChildDocument)
-                        IsAnyDocPDMUnKnown = IsAnyDocPDMUnKnown Or IsKnownPDM
+                        IsUnknownPDM = Not PDM.IsKnown(PDMChildDocument)
+                        IsAnyDocPDMUnKnown = IsAnyDocPDMUnKnown Or IsUnknownPDM
 
                         If CollectPDMDocs Then
-                            If Not IsKnownPDM Then
+                            If Not IsUnknownPDM Then
                                 IsCheckedOutByMe = PDM.IsCheckedOutByMe(PDMChildDocument)
                             End If
 
                             If WriteProperties Then
-                                If IsKnownPDM Or IsCheckedOutByMe Then
+                                If IsUnknownPDM Or IsCheckedOutByMe Then
                                     If Not IsNothing(Doc) Then
                                         swDocInfos.SW_ExportDocInfosToPDM(PDMChildDocument, Doc)
                                     End If 'Else: swComponent is SubAssembly
@@ -750,7 +746,7 @@ ErrorHandler:
                             End If
 
                             If WriteBackPropertiesFromPDM Then
-                                If Not IsKnownPDM And IsCheckedOutByMe Then
+                                If Not IsUnknownPDM And IsCheckedOutByMe Then
                                     If Not IsNothing(Doc) Then
                                         swDocInfos.SW_ImportDocInfosFromPDM(PDMChildDocument, Doc, "")
                                     End If 'Else: swComponent is SubAssembly
@@ -771,7 +767,7 @@ ErrorHandler:
                     ElseIf SetReadOnlyState Or CheckReadOnlyState Or SetReadOnlyAttributes Then
 
                         If SetReadOnlyIfNotCheckedOutByMe Then
-                            PDMChildDocument = PDM.GetDocument(Config)
+                            PDMChildDocument = PDM.GetDocument(ComponentPath)
                             SuspendReadOnlySettings = False
                             'Wenn es kein PDM File ist, muss immer Readonly Option wirksam sein -> also auch nicht verändern.
                             If IsNothing(PDMChildDocument) Then
@@ -786,7 +782,7 @@ ErrorHandler:
                         ' The file attribute is set even when the model is not loaded. The open
                         ' document's state is changed only when it is loaded.
                         If SetReadOnlyAttributes And Not SuspendReadOnlySettings Then
-                            SetReadOnlyAttribute(Config, SetReadOnly)
+                            SetReadOnlyAttribute(ComponentPath, SetReadOnly)
                         End If
 
                         If Not IsNothing(Doc) Then
@@ -799,7 +795,7 @@ ErrorHandler:
                                     ReadOnlyStateChanged = Doc.SetReadOnlyState(SetReadOnly)
                                     If Not ReadOnlyStateChanged Then
                                         AnyStateChangeFailed = True
-                                        StateChanged = False
+                                        ContinueTraversal = False
                                     End If
                                 Else
                                     ReadOnlyStateChanged = True
@@ -814,7 +810,7 @@ ErrorHandler:
 
                             AnyStateChanged = AnyStateChanged Or ReadOnlyStateChanged
                             If AnyStateChanged And CheckReadOnlyState Then
-                                StateChanged = False
+                                ContinueTraversal = False
                             End If
                         End If
 
@@ -828,16 +824,16 @@ ErrorHandler:
 
                         AnyDocDirty = AnyDocDirty Or IsSaveNeeded
                         If AnyDocDirty Then
-                            StateChanged = False
+                            ContinueTraversal = False
                         End If
                     End If
 
-                    If StateChanged Then
+                    If ContinueTraversal Then
                         'Parts nur wenn componedoc nicht offen ist, um Crash zu verhindern, wenn man diese schon offen hat
                         If IsNothing(Doc) Then
                             ' Without a loaded model, the type is taken from the file name, so
                             ' nothing is opened here.
-                            Doctype = GetDocTypeByFileName(Config)
+                            Doctype = GetDocTypeByFileName(ComponentPath)
                         Else
                             Doctype = Doc.Get_Type()
                         End If
@@ -988,7 +984,7 @@ ErrorHandler:
         Dim DependencyPath As String
         Dim KnownDependencies As String()() = Nothing
         Dim KnownInternalDependencies As String()() = Nothing
-        Dim OpenDocs As Object
+        Dim AssemblyDependencies As Object
         Dim StockFeature As String
         Dim affix As String = ""
         Dim Instance As String
@@ -1001,11 +997,11 @@ ErrorHandler:
         Dim OpenDoc As SwModelDocWrapper
         Dim tmpNames() As String
         Dim RefNames() As String
-        Dim opt As Boolean
-        Dim tmp As Boolean
+        Dim AlreadyListed As Boolean
+        Dim IsMirrorRetry As Boolean
         Dim KnownComponents As String()() = Nothing
-        Dim ser As String
-        Dim path As String
+        Dim AssemblyName As String
+        Dim ComponentName As String
         Dim LastIndex As Integer
 
         On Error GoTo ErrorHandler
@@ -1040,7 +1036,7 @@ ErrorHandler:
                 If Not IsNothing(Trim(ExtRefs(Index))) Then
                     Sep = GetSeparateNames(CStr(ExtRefs(Index)), False, True, True, True, True, True)
                     If Not IsNothing(Sep(0)) Then
-                        opt = False 'Überprüft ob schon in UnKnown Documents vorhanden
+                        AlreadyListed = False 'Überprüft ob schon in UnKnown Documents vorhanden
                         ' References are deduplicated on Sep(0). A later reference with the same
                         ' first name is dropped, not merged.
                         If IsNothing(UnknownDependencies) Then
@@ -1049,16 +1045,16 @@ ErrorHandler:
                             LastIndex = UBound(UnknownDependencies)
                             For n = 0 To LastIndex
                                 If Sep(0) = UnknownDependencies(n)(0) Then
-                                    opt = True
+                                    AlreadyListed = True
                                     Exit For
                                 End If
                             Next
-                            If opt = False Then
+                            If AlreadyListed = False Then
                                 ReDim Preserve UnknownDependencies(LastIndex + 1)
                             End If
                         End If
 
-                        If opt = False Then
+                        If AlreadyListed = False Then
                             LastIndex = UBound(UnknownDependencies)
                             UnknownDependencies(LastIndex) = Sep
                         End If
@@ -1106,17 +1102,17 @@ ErrorHandler:
         If Not IsNothing(StockFeatures) Then
             For Index = LBound(StockFeatures) To UBound(StockFeatures)
                 StockFeature = StockFeatures(Index)(0)
-                tmp = False
+                IsMirrorRetry = False
                 ' At most two passes per feature: first with the name as written, then with one
                 ' mirror suffix removed.
                 Do
                     DependencyPath = ""
-                    ser = ""
-                    path = ""
+                    AssemblyName = ""
+                    ComponentName = ""
                     StaticQuantifier = ""
                     Instance = ""
                     'Test for Mirrored Documents to determine if normal or mirrored part is known
-                    If tmp = True Then
+                    If IsMirrorRetry = True Then
                         ' Second pass only: removes the first of "-", "_Gespiegelt" or "_Mirrored"
                         ' that the name ends with, and only that one. The Len check keeps a name
                         ' that is only the suffix from becoming empty. Example: "Plate_Mirrored"
@@ -1188,28 +1184,28 @@ ErrorHandler:
                     ' CutInstanceNumber applied.
                     AtPos = InStrRev(StockFeature, "@", -1, vbBinaryCompare)
                     If AtPos > 0 Then
-                        ser = Right(StockFeature, Len(StockFeature) - AtPos)
-                        path = Left(StockFeature, AtPos - 1)
-                        path = CutInstanceNumber(path, True, StaticQuantifier)
+                        AssemblyName = Right(StockFeature, Len(StockFeature) - AtPos)
+                        ComponentName = Left(StockFeature, AtPos - 1)
+                        ComponentName = CutInstanceNumber(ComponentName, True, StaticQuantifier)
                     End If
 
-                    If ser = "" Then
+                    If AssemblyName = "" Then
                         If Not IsNothing(KnownInternalDependencies) Then
                             For n = 0 To UBound(KnownInternalDependencies)
-                                ser = KnownInternalDependencies(n)(0)
+                                AssemblyName = KnownInternalDependencies(n)(0)
                                 ' The assembly's dependencies are read from the open document when
                                 ' it is loaded, and from the file otherwise.
-                                OpenDoc = SW_GetOpenDocumentByName(ser)
+                                OpenDoc = SW_GetOpenDocumentByName(AssemblyName)
                                 If OpenDoc Is Nothing Then
-                                    OpenDocs = SwGlobals.SwApp.GetDocumentDependencies2(ser, False, False, False)
+                                    AssemblyDependencies = SwGlobals.SwApp.GetDocumentDependencies2(AssemblyName, False, False, False)
                                 Else
-                                    OpenDocs = OpenDoc.GetDependencies2(True, True, False)
+                                    AssemblyDependencies = OpenDoc.GetDependencies2(True, True, False)
                                 End If
-                                If Not IsNothing(OpenDocs) Then
+                                If Not IsNothing(AssemblyDependencies) Then
                                     ' Both calls return a flat array of name and path pairs, so
                                     ' the odd indexes hold the paths.
-                                    For DepIndex = 1 To UBound(OpenDocs) Step 2
-                                        tmpNames = GetSeparateNames(CStr(OpenDocs(DepIndex)), False, True, True, True, True, True)
+                                    For DepIndex = 1 To UBound(AssemblyDependencies) Step 2
+                                        tmpNames = GetSeparateNames(CStr(AssemblyDependencies(DepIndex)), False, True, True, True, True, True)
                                         Select Case StockFeature
                                             Case tmpNames(0), tmpNames(1), tmpNames(2)
                                                 DependencyPath = tmpNames(0)
@@ -1223,11 +1219,11 @@ ErrorHandler:
                     Else
                         If Not IsNothing(KnownInternalDependencies) Then
                             For n = 0 To UBound(KnownInternalDependencies)
-                                ' ser may match any of the first three names of a known assembly.
-                                ' It is replaced by element 0 before the path lookup.
-                                Select Case ser
+                                ' AssemblyName may match any of the first three names of a known
+                                ' assembly. It is replaced by element 0 before the path lookup.
+                                Select Case AssemblyName
                                     Case KnownInternalDependencies(n)(0), KnownInternalDependencies(n)(1), KnownInternalDependencies(n)(2)
-                                        ser = KnownInternalDependencies(n)(0)
+                                        AssemblyName = KnownInternalDependencies(n)(0)
                                         Exit For
                                 End Select
                             Next
@@ -1235,7 +1231,7 @@ ErrorHandler:
                             ' assembly after "@" is known. Otherwise every known assembly is
                             ' searched for the component.
                             If n <= UBound(KnownInternalDependencies) Then
-                                DependencyPath = GetComponentsPathNameFromAssembly(ser, path)
+                                DependencyPath = GetComponentsPathNameFromAssembly(AssemblyName, ComponentName)
                                 If Not IsNothing(DependencyPath) Then
                                     GoTo ShortCut_Exit_In_Case_PathKnown
                                 Else
@@ -1243,8 +1239,8 @@ ErrorHandler:
                                 End If
                             Else
                                 For n = 0 To UBound(KnownInternalDependencies)
-                                    ser = KnownInternalDependencies(n)(0)
-                                    DependencyPath = GetComponentsPathNameFromAssembly(ser, path)
+                                    AssemblyName = KnownInternalDependencies(n)(0)
+                                    DependencyPath = GetComponentsPathNameFromAssembly(AssemblyName, ComponentName)
                                     If Not IsNothing(DependencyPath) Then
                                         GoTo ShortCut_Exit_In_Case_PathKnown
                                     End If
@@ -1254,16 +1250,16 @@ ErrorHandler:
                         End If
                     End If
 
-' Reached when a pass finds nothing. The first miss sets tmp and retries with a mirror suffix
-' removed. The second miss leaves DependencyPath empty, and the feature is dropped.
+' Reached when a pass finds nothing. The first miss sets IsMirrorRetry and retries with a mirror
+' suffix removed. The second miss leaves DependencyPath empty, and the feature is dropped.
 ShortCut_Exit_In_Case_PathUnknown:
-                    If tmp = True Then
+                    If IsMirrorRetry = True Then
                         Exit Do
                     End If
-                    tmp = True
+                    IsMirrorRetry = True
                 Loop
-' Every GoTo to this label leaves the Do loop early. tmp tells which pass found the name: False
-' for the name as written, True for the name with one mirror suffix removed.
+' Every GoTo to this label leaves the Do loop early. IsMirrorRetry tells which pass found the
+' name: False for the name as written, True for the name with one mirror suffix removed.
 ShortCut_Exit_In_Case_PathKnown:
 
                 ' Every resolved feature is cached in KnownComponents as {name, path, instance},
@@ -1272,7 +1268,7 @@ ShortCut_Exit_In_Case_PathKnown:
                     ' A match found on the second pass is stored with a trailing "-". For example
                     ' "Plate_Mirrored" is recorded as "Plate-", so the key in KnownComponents and
                     ' the first field of the result differ from the feature name.
-                    If tmp = True Then
+                    If IsMirrorRetry = True Then
                         StockFeature = StockFeature & "-"
                     End If
 
@@ -1282,9 +1278,9 @@ ShortCut_Exit_In_Case_PathKnown:
                     If Instance = "" Then
                         Instance = GetShortName(GetFileName(DependencyPath))
                         ' n must still point at the KnownInternalDependencies entry that the
-                        ' assembly lookup matched. ser is non-empty only on that path, because it
-                        ' is reset at the start of each pass.
-                        If ser <> "" Then
+                        ' assembly lookup matched. AssemblyName is non-empty only on that path,
+                        ' because it is reset at the start of each pass.
+                        If AssemblyName <> "" Then
                             Instance = Instance & StaticQuantifier & "@" & KnownInternalDependencies(n)(2) 'Instance=Filename of Path + Instance Quantifier =  Part to be opened with extended Name
                         End If
                     End If

@@ -144,7 +144,7 @@ ErrHandler:
         Dim callbackMethod As EventHandler
         Dim method As EventHandler
         Dim menuItem As ToolStripMenuItem = Nothing
-        Dim tin As ToolStripSeparator = Nothing
+        Dim separator As ToolStripSeparator = Nothing
         Dim intIndex As Integer
 
         On Error GoTo ErrHandler
@@ -172,7 +172,7 @@ ErrHandler:
             img = Nothing
             method = callbackMethod
             menuItem = Nothing
-            tin = Nothing
+            separator = Nothing
 
             Select Case intIndex
                 Case 0
@@ -260,7 +260,7 @@ ErrHandler:
             ' An empty item name marks a separator slot. Menu items are keyed by this name so they
             ' can be found again when the menu opens.
             If strItemName = "" Then
-                tin = New ToolStripSeparator
+                separator = New ToolStripSeparator
             Else
                 menuItem = New ToolStripMenuItem(strDisplayText, img, method, strItemName)
                 If Not IsNothing(img) Then
@@ -275,8 +275,8 @@ ErrHandler:
             If Not IsNothing(menuItem) Then
                 menuItem.Enabled = bIsEnabled
                 MyDocumentContextMenuStrip.Items.Add(menuItem)
-            ElseIf Not IsNothing(tin) Then
-                MyDocumentContextMenuStrip.Items.Add(tin)
+            ElseIf Not IsNothing(separator) Then
+                MyDocumentContextMenuStrip.Items.Add(separator)
             End If
 
         Next intIndex
