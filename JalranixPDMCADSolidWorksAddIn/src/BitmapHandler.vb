@@ -54,7 +54,6 @@ public Class BitmapHandler
             ' A failed save returns an empty string instead of throwing, so callers must check for
             ' "".
             CreateFileFromResourceBitmap = ""
-            CreateFileFromResourceBitmap = ""
             File.Delete(filename)
         Finally
             If Not IsNothing(image) Then image.Dispose()
@@ -75,7 +74,6 @@ public Class BitmapHandler
             CreateFileFromResourceBitmap = filename
             files.Add(filename)
         Catch ex As Exception
-            CreateFileFromResourceBitmap = ""
             CreateFileFromResourceBitmap = ""
             File.Delete(filename)
         Finally

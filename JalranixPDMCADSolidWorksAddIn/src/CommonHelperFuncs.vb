@@ -1,5 +1,5 @@
 ''' <summary>
-''' Every routine logs its start and end and passes errors to CentralErrorHandler. Most then use
+''' Most routines log their start and end and pass errors to CentralErrorHandler. Most then use
 ''' Resume Next, so they return partial or default results instead of raising.
 ''' </summary>
 Friend Module CommonHelperFuncs
@@ -274,7 +274,7 @@ ErrorHandler:
         ' Drops the final backslash: "C:\a\b.txt" gives "C:\a", and "C:\" gives "C:".
         GetFilePath = Left(FullFileName, LastSlash - 1)
       Else
-        'There is a path with no filename (not uncommon)...
+        'There is a filename with no path...
         GetFilePath = ""
       End If
     End If
@@ -708,8 +708,6 @@ ErrorHandler:
           ' So, we Increment the nesting levels and search anew for the closing enclose character
           NestedLevel = NestedLevel + 1
           EncloseSearchPos = EncloseOpenNextPos + EncloseOpenCharLen
-          ' This is cleared so that, if the search then runs past the end, 0 is returned rather
-          ' than the closer of an inner pair.
           EncloseCloseNextPos = 0
       End Select
     Loop Until WasNestedLevel = NestedLevel Or EncloseSearchPos > ExpressionLen

@@ -9,9 +9,10 @@ Imports Jalranix.PDM.Utility
 
 ''' <summary>
 ''' Routes each menu command and each menu enable query to the current handler. The active
-''' document's handler is used when one is set; otherwise the application handler is used. Every
-''' method traps errors with On Error. After CentralErrorHandler, Resume Next carries on with the
-''' statement after the failing one.
+''' document's handler is used when one is set; otherwise the application handler answers the
+''' enable queries and the commands that need no document. Every method traps errors with On
+''' Error. After CentralErrorHandler, Resume Next carries on with the statement after the failing
+''' one.
 ''' </summary>
 Public Class SwAddInCallbacks
 

@@ -22,8 +22,7 @@ Friend Module SwDocStructure
   ''' <returns>Document structure, or nothing on error.</returns>
 
   Public Function GetDocumentStructure(ByVal ModelDoc As SwModelDocWrapper, Optional ByRef IsAnyDocPDMUnKnown As Boolean = False, Optional ByVal WritePropertiesToPDM As Boolean = False, Optional ByVal WriteBackPropertiesFromPDM As Boolean = False) As IDocument
-    ' Stays Nothing when ModelDoc is Nothing or has a document type other than part, assembly or
-    ' drawing.
+    ' Stays Nothing when ModelDoc is Nothing.
     GetDocumentStructure = Nothing
     Dim DocType As SwConst.swDocumentTypes_e
     Dim DocPath As String
@@ -32,7 +31,7 @@ Friend Module SwDocStructure
     ' Level 1 marks the top model, where the traversal starts.
     Dim level As Integer = 1
 
-    ' Every handler in this module calls CentralErrorHandler and then uses Resume Next, so
+    ' This handler calls CentralErrorHandler and then uses Resume Next, so
     ' execution continues with the statement after the one that failed and the remaining steps
     ' still run.
     On Error GoTo Err_Renamed
@@ -371,8 +370,6 @@ Err_Renamed:
 
         Select Case docType
           Case SwConst.swDocumentTypes_e.swDocPART
-            ' The same variable receives the result, so it holds the answer for the whole
-            ' structure.
             TraversePart(CType(ModelDoc, SwPartDocWrapper), Nothing, level, False, False, False, False, False, True, False, False, False, False, False, False, IsDirtyFileInStructure, False)
           Case SwConst.swDocumentTypes_e.swDocASSEMBLY
             TraverseAssembly(CType(ModelDoc, SwAssemblyDocWrapper), Nothing, level, False, False, False, False, False, True, False, False, False, False, False, False, IsDirtyFileInStructure, False)

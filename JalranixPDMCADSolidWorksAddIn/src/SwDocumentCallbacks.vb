@@ -326,9 +326,10 @@ ErrorHandler:
 
 
     ''' <summary>
-    ''' Order matters: the file and the model are made writable, assemblies are fully resolved, and
-    ''' the document is saved with its references. Only after that is anything imported, so the
-    ''' vault receives the current content. Nothing is added unless the save succeeded.
+    ''' Order matters: the model (for an assembly also the file) is made writable, assemblies are
+    ''' fully resolved, and the document is saved with its references. Only after that is anything
+    ''' imported, so the vault receives the current content. Nothing is added unless the save
+    ''' succeeded.
     ''' </summary>
     Public Function DoOnMenuItemAddFiles() As Boolean
         Dim MyAddFilesReturn As Boolean
@@ -1136,7 +1137,7 @@ ErrorHandler:
     ''' On an active-document change, this document's event handler becomes the active one. When the
     ''' last document is destroyed, the active handler is cleared and the model is dropped. The
     ''' vault is queried only when connected and a vault document exists; otherwise every flag stays
-    ''' False and all document commands are disabled.
+    ''' False and the vault-document commands are disabled.
     ''' </summary>
     Public Overloads Sub RefreshGUI_EnabledStatus(Optional ByVal IsOnActiveDocChange As Boolean = False, Optional ByVal IsOnLastDocDestroy As Boolean = False, Optional ByVal AnyUnknownDocInStructure As Boolean = False)
         Dim IsCheckedOutByMeFlag As Boolean

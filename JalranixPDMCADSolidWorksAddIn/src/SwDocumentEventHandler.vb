@@ -471,9 +471,8 @@ ErrorHandler:
             ' So a full recreate of the control and all nodes wouldnot be possible
 
             If DestroyAndCreate And Not IsNothing(MyBrowser) Then MyBrowser.ClearNodes()
-            ' Every caller in this file passes GetStructure True, so the record is rebuilt
-            ' from the model structure on each refresh. This replaces whatever record
-            ' GetDocument returned.
+            ' With GetStructure True, or without a record, the record is rebuilt from the model
+            ' structure. This replaces whatever record GetDocument returned.
             If GetStructure Or IsNothing(PsDocument) Then
                 PsDocument = SwDocStructure.GetDocumentStructure(SwDocument, False, False, False)
             End If

@@ -637,8 +637,8 @@ Friend Class SwDocumentPrint
                             PrintSheetPaperSize = PrintSheetProperties(0)
                             PrintSheetScale1 = PrintSheetProperties(2)
                             PrintSheetScale2 = PrintSheetProperties(3)
-                            PrintSheetPaperWidth = PrintSheetProperties(5)  'inches   1inch = 2.54cm = 0.0254m
-                            PrintSheetPaperHeight = PrintSheetProperties(6)  'inches
+                            PrintSheetPaperWidth = PrintSheetProperties(5)  'metres
+                            PrintSheetPaperHeight = PrintSheetProperties(6)  'metres
 
                             ' A0 and A1 sheets give 0 here, which leaves the paper to be found by
                             ' name or extent.
@@ -1001,7 +1001,8 @@ Friend Class SwDocumentPrint
             'Print
             Select Case PrintSetMode
                 ' For the print call, SetPrintOutPrinter and SetBothPrinter pass PrinterName to
-                ' PrintOut2, and the document-printer modes pass an empty name.
+                ' PrintOut2, SetDocumentPrinter an empty name, and SetPrinterDefaultMode PrinterName
+                ' only when no page setup was edited.
                 Case PrinterSetModes.SetPrinterDefaultMode
                     UsePrinterName = Not ProcessSetPageSetup
 

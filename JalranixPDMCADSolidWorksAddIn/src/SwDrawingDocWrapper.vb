@@ -112,8 +112,7 @@ ErrorHandler:
     End Function
 
     ''' <summary>
-    ''' Returns the array from the drawing, or Nothing when no drawing is held, so callers test
-    ''' IsArray before indexing.
+    ''' Returns the array from the drawing, or Nothing when no drawing is held.
     ''' </summary>
     Public Function GetSheetNames()
         GetSheetNames = Nothing

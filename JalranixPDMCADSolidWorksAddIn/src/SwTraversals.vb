@@ -208,7 +208,7 @@ Module SwTraversals
 
                             If CheckPDMKnown Or CollectPDMDocs Then
                                 ' PDMChildDocument is passed to the recursive call, so that call
-                                ' does not clear the child's own links.
+                                ' does not look the child up again.
                                 PDMChildDocument = PDM.GetDocument(Path)
 
                                 IsUnknownPDM = Not PDM.IsKnown(PDMChildDocument)
@@ -938,7 +938,6 @@ ErrorHandler:
                     'Einzig der StockFeature ist das wichtig -> bei den Subparts handelt es sich um ExternalReferences
                     Case "Stock", "FeatureStock", "MirrorStock", "XformStock"
                         If IsNothing(TmpStockFeatures) Then
-                            TmpStockFeatures = New Object()
                             TmpStockFeatures = New Object(0) {}
                         Else
                             ReDim Preserve TmpStockFeatures(UBound(TmpStockFeatures) + 1)

@@ -13,7 +13,7 @@ Friend MustInherit Class SwModelDocWrapper
     'Hosted object
     Private MyModelDoc As SldWorks.ModelDoc2
     ''' <summary>
-    ''' Only the field for the document's own type is set by the shown code: the derived constructor
+    ''' Only the field for the document's own type is set: the derived constructor
     ''' sets it, and RefreshHostedObject sets the one matching the refreshed document.
     ''' </summary>
     Protected MyPartDoc As SldWorks.PartDoc
@@ -80,8 +80,8 @@ ErrorHandler:
                     MyErr.Clear()    ' this error has been handled silently
 
                 Case Else
-                    ' The error is not cleared here, and False is returned, so the caller
-                    ' continues with the next statement.
+                    ' CentralErrorHandler logs and clears the error, and False is returned, so the
+                    ' caller continues with the next statement.
                     CommonHelperFuncs.CentralErrorHandler(True)
             End Select
         End If

@@ -363,7 +363,7 @@ ErrHandler:
             End If
 
             ' The collection lookup by key returns Nothing for an item that was never added, such
-            ' as refresh on a child node or expand and collapse on a node built without children.
+            ' as expand and collapse on a node built without children.
             ' Those items are skipped here.
             menuItem = CType(MyDocumentContextMenuStrip.Items.Item(strItemName), ToolStripMenuItem)
             If Not IsNothing(menuItem) Then
@@ -572,7 +572,8 @@ ErrHandler:
                 ' Nodes are matched to sub-documents by position. For example, 3 nodes and 5
                 ' sub-documents reuse nodes 0 to 2 and add 2 new ones, while 5 nodes and 3
                 ' sub-documents remove nodes 4 and 3. A node at a position that now holds another
-                ' document is removed, and a new node for that document takes its place.
+                ' document is removed, and the node that moves up into that position is used for
+                ' it, or a new node when none is left.
                 For intIndex = 0 To MySubDocuments.Count - 1
                     SubDocument = MySubDocuments.Item(intIndex)
                     If intIndex < .Count AndAlso Not CType(.Item(intIndex), TreeNode_Document).Document Is SubDocument Then .RemoveAt(intIndex)
